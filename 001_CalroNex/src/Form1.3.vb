@@ -1,0 +1,662 @@
+Imports GarlaLix
+Imports System.IO
+Imports System.Text
+
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+
+
+    ''' <summary>
+    ''' Runs on the UI thread for each report from the token worker, so the form's controls can be
+    ''' changed here directly.
+    ''' </summary>
+    Private Sub ibuttonBackgroundWorker_ProgressChanged(sender As Object, _
+                                                        e As System.ComponentModel.ProgressChangedEventArgs) _
+                                                            Handles ibuttonBackgroundWorker.ProgressChanged
+
+        Dim bgwInfo As BackGroundWorkersData = CType(e.UserState, BackGroundWorkersData)
+
+        ' Each report carries one record in data(0): [0] operation code, [1] token object, [2]
+        ' error byte, [3] CSV file path, [4] CSV text.
+        Dim err As Byte = CByte(bgwInfo.data(0)(2))
+        ' ib is replaced on every report, Start included, so later reads of ib use the object from
+        ' the worker.
+        ib = bgwInfo.data(0)(1)
+        Dim filepath As String = bgwInfo.data(0)(3)
+        Dim csvData As String = bgwInfo.data(0)(4)
+
+
+        ' Operation codes: 1 connect, 2 disconnect, 3 read, 4 program, 5 erase, 6 read trip data.
+        ' Any other code shows no action text but still disables the form.
+        If bgwInfo.action = BackGroundWorkActions.Start Then
+            DisableAPI()
+            If bgwInfo.data(0)(0) = 1 Then
+                ShowAction(Connecting + "...")
+            ElseIf bgwInfo.data(0)(0) = 2 Then
+                ShowAction(Disconnecting + "...")
+            ElseIf bgwInfo.data(0)(0) = 3 Then
+                ShowAction(Reading + "...")
+            ElseIf bgwInfo.data(0)(0) = 4 Then
+                ShowAction(Programming + "...")
+            ElseIf bgwInfo.data(0)(0) = 5 Then
+                ShowAction(Erasing + "...")
+            ElseIf bgwInfo.data(0)(0) = 6 Then
+                ShowAction(Readingdata + "...")
+            End If
+        ElseIf bgwInfo.action = BackGroundWorkActions.Finish Then
+            ' Every Finish report ends with HideAction and EnableAPI below, whatever the code or
+            ' error.
+            If bgwInfo.data(0)(0) = 1 Then
+                If err = 0 Then
+                    connectButton.Text = Disconnect
+                    ToolStripStatusLabel2.Text = Connected
+                    ibuttonComboBox.Items.Clear()
+                    ibuttonComboBox.Items.AddRange(ib.iButtonList())
+                    ibuttonGroupBox.Enabled = True
+                Else
+                    connectButton.Text = Connect
+                    ToolStripStatusLabel2.Text = NotConnected
+                    ibuttonGroupBox.Enabled = False
+                    clearFields()
+                End If
+            ElseIf bgwInfo.data(0)(0) = 2 Then
+                ' Disconnect resets the form whatever the error byte holds.
+                connectButton.Text = Connect
+                ToolStripStatusLabel2.Text = NotConnected
+                ibuttonGroupBox.Enabled = False
+                clearFields()
+            ElseIf bgwInfo.data(0)(0) = 3 Then
+                If err = 0 Then
+                    infoLabel.Text = ib.DESCRIPTION
+                    companyNameTextBox.Text = ib.COMPANY
+                    companyIdTextBox.Text = ib.COMPANY_ID
+                    driverIdTextBox.Text = ib.DRIVER_ID
+                    driverNameTextBox.Text = ib.FULL_NAME
+                    ' The extra-info box is not stored on its own here; it is checked exactly when
+                    ' the token holds a driver name.
+                    If driverNameTextBox.Text <> "" Then
+                        addExtraInfoCheckBox.Checked = True
+                    Else
+                        addExtraInfoCheckBox.Checked = False
+                    End If
+                    closePreviousShiftCheckBox.Checked = ib.CAN_CLOSE_PREVIOUS_SHIFT
+                    collectDataCheckBox.Checked = ib.COLLECT_DATA
+                    ownerKeyRadioButton.Checked = ib.OWNER_KEY
+                    ' Both radio buttons are set so the pair always matches the key type read.
+                    driverKeyRadioButton.Checked = (Not ib.OWNER_KEY)
+                    KeyAutoEraseCheckBox.Checked = ib.AUTO_ERASE_KEY
+                    IgnoreOwnerCheckBox.Checked = ib.IGNORE_OWNER_CODE
+                Else
+                    clearFields()
+                    MsgBox(ReadiButtonError, MsgBoxStyle.Critical)
+                End If
+            ElseIf bgwInfo.data(0)(0) = 4 Then
+                If err = 0 Then
+                    MsgBox(iButtonProgrammedsuccessfully, MsgBoxStyle.Information)
+                Else
+                    MsgBox(ProgramiButtonError, MsgBoxStyle.Critical)
+                End If
+            ElseIf bgwInfo.data(0)(0) = 5 Then
+                If err = 0 Then
+                    MsgBox(iButtonErasedsuccessfully, MsgBoxStyle.Information)
+                Else
+                    MsgBox(EraseiButtonError, MsgBoxStyle.Critical)
+                End If
+            ElseIf bgwInfo.data(0)(0) = 6 Then
+                ' For trip data only 255 counts as failure; any other value saves the CSV and
+                ' reports success.
+                If err = 255 Then
+                    MsgBox(ReadiButtondataError, MsgBoxStyle.Critical)
+                Else
+                    saveFile(filepath, csvData, False)
+                    MsgBox(iButtonReaddatasuccessfully, MsgBoxStyle.Information)
+                End If
+            End If
+            HideAction()
+            EnableAPI()
+        End If
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Returning True from TrapKey sets Handled, which drops the key so only digits and backspace
+    ''' reach the box.
+    ''' </summary>
+    Private Sub tpidnoTextBox_TextChanged(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles tpidnoTextBox.KeyPress
+        e.Handled = TrapKey(CStr(Asc(e.KeyChar)))
+    End Sub
+
+    Private Sub serialNumberTextBox_TextChanged(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles serialNumberTextBox.KeyPress
+        e.Handled = TrapKey(CStr(Asc(e.KeyChar)))
+    End Sub
+
+    ''' <summary>
+    ''' Switching mode clears all three identifier boxes so a value typed for the other mode is
+    ''' never sent.
+    ''' </summary>
+    Private Sub WithTimCardRadioButton_CheckedChanged(sender As Object, e As System.EventArgs) Handles WithTimCardRadioButton.CheckedChanged
+        tpidTextBox.Enabled = WithTimCardRadioButton.Checked
+        tpidnoTextBox.Enabled = WithTimCardRadioButton.Checked
+        serialNumberTextBox.Enabled = (Not WithTimCardRadioButton.Checked)
+
+        tpidTextBox.Text = ""
+        tpidnoTextBox.Text = ""
+        serialNumberTextBox.Text = ""
+    End Sub
+
+    Private Sub downloadButton_Click(sender As System.Object, e As System.EventArgs) Handles downloadButton.Click
+
+        Dim fromDate As DateTime
+        Dim toDate As DateTime
+        Dim filepath As String
+        Dim currentDirectory As String
+
+        ' Fields are checked in order and the first empty one turns pink and stops the check.
+        ' Later fields keep their old colour until the earlier ones are filled.
+        If userNameTextBox.Text = "" Then
+            userNameTextBox.BackColor = Color.Pink
+            Exit Sub
+        Else
+            userNameTextBox.BackColor = DefaultBackColor
+        End If
+
+        If passwordTextBox.Text = "" Then
+            passwordTextBox.BackColor = Color.Pink
+            Exit Sub
+        Else
+            passwordTextBox.BackColor = DefaultBackColor
+        End If
+
+        If WithTimCardRadioButton.Checked = True Then
+            If tpidTextBox.Text = "" Then
+                tpidTextBox.BackColor = Color.Pink
+                Exit Sub
+            Else
+                tpidTextBox.BackColor = DefaultBackColor
+            End If
+            If tpidnoTextBox.Text = "" Then
+                tpidnoTextBox.BackColor = Color.Pink
+                Exit Sub
+            Else
+                tpidnoTextBox.BackColor = DefaultBackColor
+            End If
+        Else
+            If serialNumberTextBox.Text = "" Then
+                serialNumberTextBox.BackColor = Color.Pink
+                Exit Sub
+            Else
+                serialNumberTextBox.BackColor = DefaultBackColor
+            End If
+        End If
+
+        Try
+            ' Convert.ToDateTime parses with the current culture. Text that does not parse throws
+            ' and marks the box pink.
+            fromDate = Convert.ToDateTime(fromDateMaskedTextBox.Text)
+            fromDateMaskedTextBox.BackColor = DefaultBackColor
+        Catch ex As Exception
+            fromDateMaskedTextBox.BackColor = Color.Pink
+            Exit Sub
+        End Try
+        Try
+            toDate = Convert.ToDateTime(toDateMaskedTextBox.Text)
+            toDateMaskedTextBox.BackColor = DefaultBackColor
+        Catch ex As Exception
+            toDateMaskedTextBox.BackColor = Color.Pink
+            Exit Sub
+        End Try
+
+        filepath = ""
+        currentDirectory = Directory.GetCurrentDirectory()
+        Dim saveFileDialog1 As New SaveFileDialog()
+        saveFileDialog1.InitialDirectory = currentDirectory
+        saveFileDialog1.Filter = "csv files (*.csv)|*.csv|All files (*.*)|*.*"
+        saveFileDialog1.FilterIndex = 1
+        If (saveFileDialog1.ShowDialog() = DialogResult.OK) Then
+            filepath = saveFileDialog1.FileName()
+            ' The dialog can change the process's current directory. It is restored because
+            ' settings.ini and gprs.txt are written relative to it.
+            Directory.SetCurrentDirectory(currentDirectory)
+            ' If a download is already running, the click does nothing after the dialog closes.
+            If Not gprsBackgroundWorker.IsBusy() Then
+                Dim bgwInfo As New BackGroundWorkersData()
+                ' The order of these items sets the indexes DoWork reads: 0 user, 1 password, 2
+                ' mode, 3-5 identifiers, 6-7 dates, 8 path, 9 text-copy flag.
+                bgwInfo.data.Add(userNameTextBox.Text)
+                bgwInfo.data.Add(passwordTextBox.Text)
+                bgwInfo.data.Add(WithTimCardRadioButton.Checked)
+                bgwInfo.data.Add(tpidTextBox.Text)
+                bgwInfo.data.Add(tpidnoTextBox.Text)
+                bgwInfo.data.Add(serialNumberTextBox.Text)
+                bgwInfo.data.Add(fromDate)
+                bgwInfo.data.Add(toDate)
+                bgwInfo.data.Add(filepath)
+                bgwInfo.data.Add(createTxtCheckBox.Checked)
+                gprsBackgroundWorker.RunWorkerAsync(bgwInfo)
+            End If
+        End If
+
+    End Sub
+
+    Private Sub gprsBackgroundWorker_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles gprsBackgroundWorker.DoWork
+
+        ' Holding the form's lock keeps this body from running alongside other code that locks on
+        ' the form.
+        SyncLock Me
+            Dim bgwInfo As BackGroundWorkersData = CType(e.Argument, BackGroundWorkersData)
+            Dim gprsCom As ComGPRS = New ComGPRS()
+            Dim err As Byte
+
+            gprsBackgroundWorker.ReportProgress(1, New BackGroundWorkersData(0, ""))
+
+            gprsCom.setCredentials(bgwInfo.data(0), bgwInfo.data(1))
+
+            If bgwInfo.data(2) = True Then
+                gprsCom.setTaxiIdentifiers(bgwInfo.data(3), bgwInfo.data(4))
+            Else
+                gprsCom.setTaxiIdentifiers(bgwInfo.data(5))
+            End If
+
+            ' Both dates go to the server as eight-digit year-month-day strings. The time of day
+            ' is dropped.
+            err = gprsCom.downloadDataFromServer(Convert.ToDateTime(bgwInfo.data(6)).ToString("yyyyMMdd"), Convert.ToDateTime(bgwInfo.data(7)).ToString("yyyyMMdd"))
+
+            If err = 0 Then
+                ' Rewinds so the file save and the text copy below both start from the first
+                ' record.
+                gprsCom.rewind()
+                gprsCom.saveDataToFile(bgwInfo.data(8), False)
+                If bgwInfo.data(9) = True Then
+                    ' Empties gprs.txt first, then appends each record, so the copy never mixes
+                    ' with an earlier download.
+                    saveFile(Directory.GetCurrentDirectory() + "\gprs.txt", "", False)
+                    Do
+                        Dim str As Object = gprsCom.readNext
+
+                        Try
+                            ' readNext returns 100 after the last record. A record that cannot be
+                            ' compared with 100 throws here. The exception is swallowed and that
+                            ' record is still written.
+                            If str = 100 Then
+                                Exit Do
+                            End If
+                        Catch ex As Exception
+                        End Try
+
+                        saveFile(Directory.GetCurrentDirectory() + "\gprs.txt", str.ToString, True)
+                    Loop While 1
+                End If
+            Else
+                MsgBox("Error: " + CStr(err), MsgBoxStyle.Critical, "Error!")
+            End If
+
+            gprsBackgroundWorker.ReportProgress(1, New BackGroundWorkersData(1, ""))
+
+        End SyncLock
+
+    End Sub
+
+    Private Sub gprsBackgroundWorker_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles gprsBackgroundWorker.ProgressChanged
+
+        Dim bgwInfo As BackGroundWorkersData = CType(e.UserState, BackGroundWorkersData)
+
+        If bgwInfo.action = BackGroundWorkActions.Start Then
+            DisableAPI()
+            ShowAction("Downloading data...")
+        ElseIf bgwInfo.action = BackGroundWorkActions.Finish Then
+            HideAction()
+            EnableAPI()
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Returns 0 on success and 255 on any exception. append only matters when the file already
+    ''' exists.
+    ''' </summary>
+    Friend Function saveFile(path As String, data As String, append As Boolean) As Byte
+
+        Dim objWriter As StreamWriter
+
+        Try
+
+            If File.Exists(path) Then
+                ' Clears attributes such as read-only first, so an existing file with them can
+                ' still be opened for writing.
+                File.SetAttributes(path, FileAttributes.Normal)
+                objWriter = New StreamWriter(path, append, Encoding.UTF8)
+            Else
+                objWriter = File.CreateText(path)
+                File.SetAttributes(path, FileAttributes.Normal)
+            End If
+
+            objWriter.Write(data)
+            objWriter.Close()
+            objWriter.Dispose()
+
+        Catch Ex As Exception
+
+            Return 255
+
+        End Try
+
+        Return 0
+
+    End Function
+
+    ''' <summary>
+    ''' Returns "" on any failure, the same result as an existing empty file.
+    ''' </summary>
+    Friend Function loadFile(path As String) As String
+
+        Dim objReader As StreamReader
+
+        Try
+
+            objReader = New StreamReader(path, Encoding.UTF8)
+            loadFile = objReader.ReadToEnd()
+            objReader.Close()
+            objReader.Dispose()
+
+        Catch Ex As Exception
+
+            loadFile = ""
+
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' KCode is the character code as a string. VB converts it to a number for these comparisons.
+    ''' Codes 48-57 are digits 0-9 and 8 is backspace. True means the key is rejected.
+    ''' </summary>
+    Function TrapKey(KCode As String) As Boolean
+        If (KCode >= 48 And KCode <= 57) Or (KCode = 8) Then
+            TrapKey = False
+        Else
+            TrapKey = True
+        End If
+    End Function
+
+    Friend Function TrapKeyHEX(KCode As String) As Boolean
+        ' Accepts digits, a-f (97-102), A-F (65-70) and backspace.
+        If (KCode >= 48 And KCode <= 57) Or (KCode = 8) Or (KCode >= 97 And KCode <= 102) Or (KCode >= 65 And KCode <= 70) Then
+            TrapKeyHEX = False
+        Else
+            TrapKeyHEX = True
+        End If
+    End Function
+
+    Private Sub driverIdTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles driverIdTextBox.KeyPress, RFID_DriverIdTextBox2.KeyPress
+        e.Handled = DriverTrapKey(CStr(Asc(e.KeyChar)))
+    End Sub
+
+
+    Private Function DriverTrapKey(KCode As String) As Boolean
+        ' Accepts printable ASCII from 33 to 126 plus backspace, so space (32) and non-ASCII
+        ' characters are rejected.
+        If (KCode >= 33 And KCode <= 126) Or (KCode = 8) Then
+            DriverTrapKey = False
+        Else
+            DriverTrapKey = True
+        End If
+    End Function
+
+    Private Sub ApiTabControl_TabIndexChanged(sender As Object, e As EventArgs) Handles ApiTabControl.TabIndexChanged
+        ShowExtraControls()
+    End Sub
+
+    Private Sub EnglishToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EnglishToolStripMenuItem.Click
+        ChangeLanguage(0)
+        DeutschToolStripMenuItem.Checked = False
+    End Sub
+
+    Private Sub DeutschToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeutschToolStripMenuItem.Click
+        ChangeLanguage(1)
+        EnglishToolStripMenuItem.Checked = False
+    End Sub
+
+    ''' <summary>
+    ''' value 0 is English and 1 is German. Above 1 the lookups fall back to English.
+    ''' </summary>
+    Private Sub ChangeLanguage(value As Integer)
+
+        Dim settings As String
+
+        languageValue = value
+        If value > 1 Then value = 0
+
+        ' texts holds pairs: the English string at an even index and the German one right after
+        ' it, so base + value picks the language.
+        connectionGroupBox.Text = texts(0 + value)
+        selectAdapterLabel.Text = texts(2 + value)
+        selectPortLabel.Text = texts(4 + value)
+        connectButton.Text = texts(6 + value)
+
+        selectiButtonLabel.Text = texts(8 + value)
+        ibuttonInfoLabel.Text = texts(10 + value)
+        companyNameLabel.Text = texts(12 + value)
+        companyIdLabel.Text = texts(14 + value)
+        driverIdLabel.Text = texts(16 + value)
+        addextrainfoLabel.Text = texts(18 + value)
+        driverNameLabel.Text = texts(20 + value)
+        keyTypeLabel.Text = texts(22 + value)
+        ownerKeyRadioButton.Text = texts(24 + value)
+        driverKeyRadioButton.Text = texts(26 + value)
+        closePreviousShiftLabel.Text = texts(28 + value)
+        collectDataLabel.Text = texts(30 + value)
+        KeyAutoEraseLabel.Text = texts(32 + value)
+        IgnoreOwnerLabel.Text = texts(34 + value)
+        programButton.Text = texts(36 + value)
+        quickFormatButton.Text = texts(38 + value)
+
+        ToolStripStatusLabel1.Text = texts(40 + value)
+        ToolStripStatusLabel2.Text = texts(42 + value)
+
+        ToolTip1.SetToolTip(readiButtonButton, texts(44 + value))
+        ToolTip1.SetToolTip(SaveBinDataButton, texts(46 + value))
+        ToolTip1.SetToolTip(cleariButtonButton, texts(48 + value))
+        ToolTip1.SetToolTip(WriteBinDataButton, texts(50 + value))
+
+        Connected = texts(52 + value)
+        Connecting = texts(54 + value)
+        Disconnecting = texts(56 + value)
+        Reading = texts(58 + value)
+        Programming = texts(60 + value)
+        Erasing = texts(62 + value)
+        Readingdata = texts(64 + value)
+
+        Disconnect = texts(66 + value)
+        Connect = texts(68 + value)
+        NotConnected = texts(70 + value)
+
+        ReadiButtonError = texts(72 + value)
+        iButtonProgrammedsuccessfully = texts(74 + value)
+        ProgramiButtonError = texts(76 + value)
+        iButtonErasedsuccessfully = texts(78 + value)
+        EraseiButtonError = texts(80 + value)
+        ReadiButtondataError = texts(82 + value)
+        iButtonReaddatasuccessfully = texts(84 + value)
+
+        RFID_GroupBox1.Text = texts(0 + value)
+        NFC_RFID_ConnectButton.Text = texts(68 + value)
+        RFID_DeviceNameLabel.Text = texts(86 + value)
+        RFID_DeviceVersionLabel.Text = texts(88 + value)
+        RFID_Card_SerialLabel.Text = texts(90 + value)
+        RFID_CompanyNameTextBox.Text = texts(12 + value)
+        RFID_OwnerIdTextBox.Text = texts(14 + value)
+        RFID_DriverIdTextBox.Text = texts(16 + value)
+        RFID_ExtraInfoLabel.Text = texts(18 + value)
+        RFID_DriverNameLabel.Text = texts(20 + value)
+        RFID_KeyTypeLabel.Text = texts(22 + value)
+        RFID_OwnerRadioButton.Text = texts(24 + value)
+        RFID_DriverRadioButton.Text = texts(26 + value)
+        RFID_CanClosePreviousLabel.Text = texts(28 + value)
+        RFID_CollectDataLabel.Text = texts(30 + value)
+        RFID_AutoEraseLabel.Text = texts(32 + value)
+        RFID_IgnoreOwnerCodeLabel.Text = texts(34 + value)
+        RFID_FormatButton.Text = texts(36 + value)
+
+        ToolTip1.SetToolTip(RFID_Card_ReadButton, texts(122 + value))
+        ToolTip1.SetToolTip(RFID_SaveButton, texts(92 + value))
+        ToolTip1.SetToolTip(RFID_EraseButton, texts(94 + value))
+        ToolTip1.SetToolTip(RFID_ExportButton, texts(96 + value))
+        ToolTip1.SetToolTip(RFID_ImportButton, texts(98 + value))
+
+        ' Overwrites settings.ini with a "[Language]" line followed by the index on the next line.
+        settings = "[Language]" & vbNewLine & CStr(value) & vbNewLine
+
+        saveFile(Directory.GetCurrentDirectory() + "\settings.ini", settings, False)
+
+    End Sub
+
+
+    Private Sub NFC_RFID_ConnectButton_Click(sender As Object, e As EventArgs) Handles NFC_RFID_ConnectButton.Click
+
+        ' The adaptor state is read from the button caption. Connect is assumed when the caption
+        ' equals the Connect text for languageValue, so the caption must come from texts with the
+        ' same index.
+        If NFC_RFID_ConnectButton.Text = texts(68 + languageValue) Then
+
+            Dim ret As UInt16 = rfid.RFID_Adaptor_Connect()
+            If ret <> 0 Then
+
+                RFID_GroupBox2.Enabled = False
+                MsgBox(texts(100 + languageValue), MsgBoxStyle.Critical)
+
+            Else
+                NFC_RFID_ConnectButton.Text = texts(66 + languageValue)
+                RFID_DeviceNameLabel2.Text = rfid.Device_Name
+                RFID_DeviceVersionLabel2.Text = rfid.Device_Version
+                RFID_GroupBox2.Enabled = True
+                ToolStripStatusLabel2.Text = texts(52 + languageValue)
+            End If
+        Else
+            Dim ret As UInt16 = rfid.RFID_Adaptor_Disconnect()
+            If ret <> 0 Then
+                RFID_GroupBox2.Enabled = False
+                MsgBox(texts(100 + languageValue), MsgBoxStyle.Critical)
+            Else
+                NFC_RFID_ConnectButton.Text = texts(68 + languageValue)
+                RFID_DeviceNameLabel2.Text = "-"
+                RFID_DeviceVersionLabel2.Text = "-"
+                RFID_GroupBox2.Enabled = False
+                ToolStripStatusLabel2.Text = texts(70 + languageValue)
+            End If
+        End If
+    End Sub
+
+    Private Sub RFID_Card_ReadButton_Click(sender As Object, e As EventArgs) Handles RFID_Card_ReadButton.Click
+
+        DisableAPI()
+        ShowAction(Reading + "...")
+
+        Dim ret As UInt16 = rfid.RFID_Card_Info()
+
+        ' error reading card
+        If ret <> 0 Then
+            ' On failure the card model is shown in red and every field is reset to an empty
+            ' driver key.
+            RFID_Card_SerialLabel2.ForeColor = Color.Red
+            RFID_Card_SerialLabel2.Text = rfid.Card_Model
+
+            RFID_CompanyNameTextBox2.Text = ""
+            RFID_OwnerIdTextBox2.Text = ""
+            RFID_DriverIdTextBox2.Text = ""
+            RFID_DriverNameTextBox.Text = ""
+            RFID_ExtraInfoCheckBox.Checked = False
+            RFID_OwnerRadioButton.Checked = False
+            RFID_DriverRadioButton.Checked = True
+            RFID_CollectDataCheckBox.Checked = False
+            RFID_CanClosePreviousCheckBox.Checked = False
+            RFID_IgnoreOwnerCodeCheckBox.Checked = False
+            RFID_AutoEraseCheckBox.Checked = False
+
+            HideAction()
+            EnableAPI()
+            MsgBox(texts(102 + languageValue), MsgBoxStyle.Critical)
+        Else
+            ' card found
+            RFID_Card_SerialLabel2.ForeColor = Color.Black
+            RFID_Card_SerialLabel2.Text = rfid.Card_Serial & " - " & rfid.Card_Size
+            RFID_CompanyNameTextBox2.Text = rfid.COMPANY
+            RFID_OwnerIdTextBox2.Text = rfid.COMPANY_ID
+            RFID_DriverIdTextBox2.Text = rfid.DRIVER_ID
+            RFID_DriverNameTextBox.Text = rfid.FULL_NAME
+            RFID_ExtraInfoCheckBox.Checked = False
+            If rfid.FULL_NAME.Length > 0 Then
+                RFID_ExtraInfoCheckBox.Checked = True
+            End If
+            RFID_OwnerRadioButton.Checked = rfid.OWNER_KEY
+            RFID_DriverRadioButton.Checked = Not rfid.OWNER_KEY
+            RFID_CollectDataCheckBox.Checked = rfid.COLLECT_DATA
+            RFID_CanClosePreviousCheckBox.Checked = rfid.CAN_CLOSE_PREVIOUS_SHIFT
+            RFID_IgnoreOwnerCodeCheckBox.Checked = rfid.IGNORE_OWNER_CODE
+            RFID_AutoEraseCheckBox.Checked = rfid.AUTO_ERASE_KEY
+
+            HideAction()
+            EnableAPI()
+
+        End If
+
+    End Sub
+
+    Private Sub RFID_FormatButton_Click(sender As Object, e As EventArgs) Handles RFID_FormatButton.Click
+
+        Dim driver_full_name As String
+
+        DisableAPI()
+
+        ' Only CR is removed. LF from multiline text stays and counts toward the 64-character
+        ' limit.
+        driver_full_name = RFID_DriverNameTextBox.Text.Replace(vbCr, "")
+        ' Checked before ShowAction, so an early return only needs EnableAPI.
+        If (driver_full_name.Length > 64) Then
+            MsgBox("The driver name is too long. Please enter a smaller driver name.", MsgBoxStyle.Critical)
+            EnableAPI()
+            Return
+        End If
+        ShowAction(Erasing + "...")
+        ' Reads the card again so the serial label shows the card about to be formatted.
+        rfid.RFID_Card_Info()
+
+        RFID_Card_SerialLabel2.ForeColor = Color.Black
+        RFID_Card_SerialLabel2.Text = rfid.Card_Serial & " - " & rfid.Card_Size
+
+
+        ' The flag byte relies on CInt(True) = -1 (all bits set), so each And keeps just its bit.
+        ' The collect-data bit 4 is set when the box is unchecked. Example: can-close, owner key
+        ' and collect data checked, others clear: 1 + 2 + 0 = 3.
+        Dim result As UInt16 = rfid.RFID_Card_Format(RFID_OwnerIdTextBox2.Text.ToUpper(), RFID_CompanyNameTextBox2.Text, RFID_DriverIdTextBox2.Text, _
+            CByte((CInt(RFID_CanClosePreviousCheckBox.Checked) And 1) + _
+            (CInt(RFID_OwnerRadioButton.Checked) And 2) + _
+            (CInt(Not RFID_CollectDataCheckBox.Checked) And 4) + _
+            (CInt(RFID_ExtraInfoCheckBox.Checked) And 8) + _
+            (CInt(RFID_IgnoreOwnerCodeCheckBox.Checked) And 16) + _
+            (CInt(RFID_AutoEraseCheckBox.Checked) And 32)), _
+            driver_full_name)
+
+        ' The form is re-enabled before the result box so it does not stay disabled while the box
+        ' is open.
+        HideAction()
+        EnableAPI()
+
+        If result <> 0 Then
+            MsgBox(texts(118 + languageValue), MsgBoxStyle.Critical)
+        Else
+            MsgBox(texts(120 + languageValue), MsgBoxStyle.Information)
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' The name box is only editable while extra info is checked. Its text stays when the box is
+    ''' cleared and is still sent on format.
+    ''' </summary>
+    Private Sub RFID_ExtraInfoCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles RFID_ExtraInfoCheckBox.CheckedChanged
+        RFID_DriverNameTextBox.Enabled = RFID_ExtraInfoCheckBox.Checked
+    End Sub
+
+End Class
