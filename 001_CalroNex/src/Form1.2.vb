@@ -142,4 +142,76 @@ Partial Public Class Form1
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Applies the language that ChangeLanguage saved in settings.ini, fills the adapter list and shows the
+    ''' extra controls when the program is started with -extra.
+    ''' </summary>
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Dim settings() As String = loadFile(Directory.GetCurrentDirectory() + "\settings.ini").Split(New String() {vbNewLine}, StringSplitOptions.None)
+        If settings.Length > 1 AndAlso settings(0) = "[Language]" AndAlso settings(1) = "1" Then
+            ChangeLanguage(1)
+            EnglishToolStripMenuItem.Checked = False
+            DeutschToolStripMenuItem.Checked = True
+        End If
+
+        adapterComboBox.Items.AddRange(ib.getAdapterList())
+        If adapterComboBox.Items.Count > 0 Then adapterComboBox.SelectedIndex = 0
+
+        VisibleExtraControls = Environment.GetCommandLineArgs().Contains("-extra")
+        ShowExtraControls()
+    End Sub
+
+    ''' <summary>
+    ''' The tabs take no input while a job runs.
+    ''' </summary>
+    Private Sub DisableAPI()
+        ApiTabControl.Enabled = False
+    End Sub
+
+    Private Sub EnableAPI()
+        ApiTabControl.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' Shows the action panel with its marquee bar in front of the form, painted at once since the NFC/RFID
+    ''' jobs run on the UI thread.
+    ''' </summary>
+    Private Sub ShowAction(text As String)
+        ActionLabel.Text = text
+        actionPanel.BringToFront()
+        actionPanel.Visible = True
+        actionPanel.Refresh()
+    End Sub
+
+    Private Sub HideAction()
+        actionPanel.Visible = False
+    End Sub
+
+    ''' <summary>
+    ''' Empties what a read of a key fills, the key type back to Driver Key.
+    ''' </summary>
+    Private Sub clearFields()
+        infoLabel.Text = ""
+        companyNameTextBox.Text = ""
+        companyIdTextBox.Text = ""
+        driverIdTextBox.Text = ""
+        driverNameTextBox.Text = ""
+        addExtraInfoCheckBox.Checked = False
+        closePreviousShiftCheckBox.Checked = False
+        collectDataCheckBox.Checked = False
+        KeyAutoEraseCheckBox.Checked = False
+        IgnoreOwnerCheckBox.Checked = False
+        ownerKeyRadioButton.Checked = False
+        driverKeyRadioButton.Checked = True
+    End Sub
+
+    Private Sub ShowExtraControls()
+        quickFormatButton.Visible = VisibleExtraControls
+        SaveBinDataButton.Visible = VisibleExtraControls
+        WriteBinDataButton.Visible = VisibleExtraControls
+        RFID_ExportButton.Visible = VisibleExtraControls
+        RFID_ImportButton.Visible = VisibleExtraControls
+        createTxtCheckBox.Visible = VisibleExtraControls
+    End Sub
+
 End Class

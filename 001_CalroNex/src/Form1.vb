@@ -17,5 +17,29 @@ Partial Public Class Form1
 
 #Region "Variables"
 
+    ''' <summary>
+    ''' What a report of a background worker tells ProgressChanged: a job starts or finishes.
+    ''' </summary>
+    Friend Enum BackGroundWorkActions
+        Start = 0
+        Finish = 1
+    End Enum
+
+    ''' <summary>
+    ''' The argument of a background worker and of each of its reports: an action and a list of items.
+    ''' </summary>
+    Friend Class BackGroundWorkersData
+        Friend action As BackGroundWorkActions
+        Friend data As New List(Of Object)
+
+        Friend Sub New()
+        End Sub
+
+        Friend Sub New(action As BackGroundWorkActions, item As Object)
+            Me.action = action
+            data.Add(item)
+        End Sub
+    End Class
+
 #End Region
 End Class
