@@ -626,16 +626,9 @@ Partial Public Class Form1
         RFID_Card_SerialLabel2.Text = rfid.Card_Serial & " - " & rfid.Card_Size
 
 
-        ' The flag byte relies on CInt(True) = -1 (all bits set), so each And keeps just its bit.
-        ' The collect-data bit 4 is set when the box is unchecked. Example: can-close, owner key
-        ' and collect data checked, others clear: 1 + 2 + 0 = 3.
         Dim result As UInt16 = rfid.RFID_Card_Format(RFID_OwnerIdTextBox2.Text.ToUpper(), RFID_CompanyNameTextBox2.Text, RFID_DriverIdTextBox2.Text, _
-            CByte((CInt(RFID_CanClosePreviousCheckBox.Checked) And 1) + _
-            (CInt(RFID_OwnerRadioButton.Checked) And 2) + _
-            (CInt(Not RFID_CollectDataCheckBox.Checked) And 4) + _
-            (CInt(RFID_ExtraInfoCheckBox.Checked) And 8) + _
-            (CInt(RFID_IgnoreOwnerCodeCheckBox.Checked) And 16) + _
-            (CInt(RFID_AutoEraseCheckBox.Checked) And 32)), _
+            ConfigurationFlags(RFID_CanClosePreviousCheckBox.Checked, RFID_OwnerRadioButton.Checked, RFID_CollectDataCheckBox.Checked, _
+                               RFID_ExtraInfoCheckBox.Checked, RFID_IgnoreOwnerCodeCheckBox.Checked, RFID_AutoEraseCheckBox.Checked), _
             driver_full_name)
 
         ' The form is re-enabled before the result box so it does not stay disabled while the box
@@ -652,11 +645,191 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
+    ''' The configuration flag byte of a key or card, built from the boxes of its tab.
+    ''' </summary>
+    Friend Function ConfigurationFlags(canClosePrevious As Boolean, ownerKey As Boolean, collectData As Boolean, _
+                                       extraInfo As Boolean, ignoreOwnerCode As Boolean, autoErase As Boolean) As Byte
+        ' The flag byte relies on CInt(True) = -1 (all bits set), so each And keeps just its bit.
+        ' The collect-data bit 4 is set when the box is unchecked. Example: can-close, owner key
+        ' and collect data checked, others clear: 1 + 2 + 0 = 3.
+        Return CByte((CInt(canClosePrevious) And 1) + _
+            (CInt(ownerKey) And 2) + _
+            (CInt(Not collectData) And 4) + _
+            (CInt(extraInfo) And 8) + _
+            (CInt(ignoreOwnerCode) And 16) + _
+            (CInt(autoErase) And 32))
+    End Function
+
+    ''' <summary>
     ''' The name box is only editable while extra info is checked. Its text stays when the box is
     ''' cleared and is still sent on format.
     ''' </summary>
     Private Sub RFID_ExtraInfoCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles RFID_ExtraInfoCheckBox.CheckedChanged
         RFID_DriverNameTextBox.Enabled = RFID_ExtraInfoCheckBox.Checked
     End Sub
+
+#Region "i-Button tab"
+
+    ''' <summary>
+    ''' Runs one operation of ibuttonBackgroundWorker with what the i-Button tab holds. A click while an
+    ''' operation runs does nothing.
+    ''' </summary>
+    Private Sub runiButtonOperation(operation As Integer, Optional quick As Boolean = False, Optional filepath As String = "")
+        If ibuttonBackgroundWorker.IsBusy() Then Exit Sub
+        Dim bgwInfo As New BackGroundWorkersData()
+        ' The order of these items sets the indexes iButtonOperation reads: 0 operation, 1 adapter,
+        ' 2 port, 3 key, 4 company ID, 5 company, 6 driver ID, 7 flags, 8 driver name, 9 quick
+        ' format, 10 CSV path, 11 CSV header language.
+        bgwInfo.data.Add(operation)
+        bgwInfo.data.Add(adapterComboBox.Text)
+        bgwInfo.data.Add(portTextBox.Text)
+        bgwInfo.data.Add(ibuttonComboBox.Text)
+        bgwInfo.data.Add(companyIdTextBox.Text.ToUpper())
+        bgwInfo.data.Add(companyNameTextBox.Text)
+        bgwInfo.data.Add(driverIdTextBox.Text)
+        bgwInfo.data.Add(ConfigurationFlags(closePreviousShiftCheckBox.Checked, ownerKeyRadioButton.Checked, collectDataCheckBox.Checked, _
+                                            addExtraInfoCheckBox.Checked, IgnoreOwnerCheckBox.Checked, KeyAutoEraseCheckBox.Checked))
+        bgwInfo.data.Add(driverNameTextBox.Text.Replace(vbCr, ""))
+        bgwInfo.data.Add(quick)
+        bgwInfo.data.Add(filepath)
+        bgwInfo.data.Add(If(languageValue = 1, "Deutsch", "English"))
+        ibuttonBackgroundWorker.RunWorkerAsync(bgwInfo)
+    End Sub
+
+    Private Sub ibuttonBackgroundWorker_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles ibuttonBackgroundWorker.DoWork
+        SyncLock Me
+            Dim bgwInfo As BackGroundWorkersData = CType(e.Argument, BackGroundWorkersData)
+            ibuttonBackgroundWorker.ReportProgress(1, New BackGroundWorkersData(BackGroundWorkActions.Start, New Object() {bgwInfo.data(0), ib, 0, bgwInfo.data(10), ""}))
+            ibuttonBackgroundWorker.ReportProgress(1, New BackGroundWorkersData(BackGroundWorkActions.Finish, iButtonOperation(bgwInfo.data)))
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Runs one operation on ib and returns the record that ibuttonBackgroundWorker_ProgressChanged
+    ''' reads: operation code, ib, error byte, CSV file path and CSV text. An exception gives 255.
+    ''' </summary>
+    Friend Function iButtonOperation(args As List(Of Object)) As Object()
+        Dim err As Byte = 0
+        Dim csvData As New StringBuilder
+
+        Try
+            ' Erase keeps the key and the sizes that its read found.
+            If args(0) = 3 OrElse args(0) = 4 OrElse args(0) = 6 Then ib.setID(args(3))
+            Select Case args(0)
+                Case 1
+                    err = ib.adapterConnect(args(1), args(2))
+                Case 2
+                    err = ib.adapterDisconnect()
+                Case 3
+                    err = ib.ReadParameters()
+                Case 4
+                    If args(9) Then
+                        err = ib.QuickFormatKey(args(4), args(5), args(6), args(7), args(8))
+                    Else
+                        err = ib.FormatKey(args(4), args(5), args(6), args(7), args(8))
+                    End If
+                Case 5
+                    err = ib.ClearAllData()
+                Case 6
+                    ' ProgressChanged takes only 255 as a failure of this operation.
+                    If ib.ReadParameters() <> 0 OrElse ib.readAllData() <> 0 Then Return New Object() {args(0), ib, Byte.MaxValue, args(10), ""}
+                    csvData.Append(ib.GoBD_CSV(args(11)) & vbNewLine)
+                    Do
+                        Dim record As Object = ib.readNext()
+                        If record Is Nothing Then Exit Do
+                        If TypeOf record Is Byte Then
+                            err = record
+                            Exit Do
+                        End If
+                        If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then csvData.Append(record.GoBD_CSV() & vbNewLine)
+                    Loop
+            End Select
+        Catch ex As Exception
+            err = Byte.MaxValue
+        End Try
+
+        Return New Object() {args(0), ib, err, args(10), csvData.ToString}
+    End Function
+
+    Private Sub connectButton_Click(sender As Object, e As EventArgs) Handles connectButton.Click
+        runiButtonOperation(If(connectButton.Text = Disconnect, 2, 1))
+    End Sub
+
+    ''' <summary>
+    ''' Reads the key that the user chooses. A click on the box itself comes before the choice.
+    ''' </summary>
+    Private Sub ibuttonComboBox_Click(sender As Object, e As EventArgs) Handles ibuttonComboBox.SelectionChangeCommitted
+        runiButtonOperation(3)
+    End Sub
+
+    Private Sub programButton_Click(sender As Object, e As EventArgs) Handles programButton.Click
+        runiButtonOperation(4)
+    End Sub
+
+    Private Sub quickFormatButton_Click(sender As Object, e As EventArgs) Handles quickFormatButton.Click
+        runiButtonOperation(4, True)
+    End Sub
+
+    Private Sub cleariButtonButton_Click(sender As Object, e As EventArgs) Handles cleariButtonButton.Click
+        runiButtonOperation(5)
+    End Sub
+
+    Private Sub readiButtonButton_Click(sender As Object, e As EventArgs) Handles readiButtonButton.Click
+        Dim filepath As String = askFilePath(New SaveFileDialog(), "csv files (*.csv)|*.csv|All files (*.*)|*.*")
+        If filepath <> "" Then runiButtonOperation(6, False, filepath)
+    End Sub
+
+    Private Sub SaveBinDataButton_Click(sender As Object, e As EventArgs) Handles SaveBinDataButton.Click
+        Dim filepath As String = askFilePath(New SaveFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
+        If filepath = "" Then Exit Sub
+        Dim data As String = ib.exportData()
+        ' exportData gives the memory as hex digits, or a short error code.
+        If data.Length < 2 * 64 Then
+            MsgBox(ReadiButtonError, MsgBoxStyle.Critical)
+        Else
+            writeToBinFile(data, filepath)
+        End If
+    End Sub
+
+    Private Sub WriteBinDataButton_Click(sender As Object, e As EventArgs) Handles WriteBinDataButton.Click
+        Dim filepath As String = askFilePath(New OpenFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
+        If filepath = "" Then Exit Sub
+        If ib.importData(readFromBinFile(filepath)) = 0 Then
+            MsgBox(iButtonProgrammedsuccessfully, MsgBoxStyle.Information)
+        Else
+            MsgBox(ProgramiButtonError, MsgBoxStyle.Critical)
+        End If
+    End Sub
+
+    Private Sub BinToTextButton_Click(sender As Object, e As EventArgs) Handles BinToTextButton.Click
+        Dim binpath As String = askFilePath(New OpenFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
+        If binpath = "" Then Exit Sub
+        Dim text As String = ib.BinToText(readFromBinFile(binpath))
+        Dim textpath As String = askFilePath(New SaveFileDialog(), "txt files (*.txt)|*.txt|All files (*.*)|*.*")
+        If textpath <> "" Then saveFile(textpath, text, False)
+    End Sub
+
+    ''' <summary>
+    ''' Asks for a file in a dialog that starts in the current directory and gives it back, "" when the
+    ''' dialog is cancelled. The current directory is restored, as settings.ini is written there.
+    ''' </summary>
+    Private Function askFilePath(dialog As FileDialog, filter As String) As String
+        Dim currentDirectory As String = Directory.GetCurrentDirectory()
+        dialog.InitialDirectory = currentDirectory
+        dialog.Filter = filter
+        dialog.FilterIndex = 1
+        askFilePath = If(dialog.ShowDialog() = DialogResult.OK, dialog.FileName(), "")
+        Directory.SetCurrentDirectory(currentDirectory)
+    End Function
+
+    Private Sub addExtraInfoCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles addExtraInfoCheckBox.CheckedChanged
+        driverNameTextBox.Enabled = addExtraInfoCheckBox.Checked
+    End Sub
+
+    Private Sub companyIdTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles companyIdTextBox.KeyPress, RFID_OwnerIdTextBox2.KeyPress
+        e.Handled = TrapKeyHEX(CStr(Asc(e.KeyChar)))
+    End Sub
+
+#End Region
 
 End Class

@@ -1,0 +1,147 @@
+Imports System.IO
+Imports Xunit
+
+' The i-Button tab's jobs, through Form1.iButtonOperation (what ibuttonBackgroundWorker runs) on
+' copies of the stand-in keys.
+Public Class IButtonTests
+    Implements IDisposable
+
+    Const BlankKey As String = "9B0000012A4C7D23"
+    Const DataKey As String = "E20000012A4C7E23"
+
+    Private ReadOnly keys As String = TestFolder.Create()
+    Private ReadOnly form As New CalroNex.Form1()
+
+    Public Sub New()
+        For Each file As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OneWireKeys"))
+            System.IO.File.Copy(file, Path.Combine(keys, Path.GetFileName(file)))
+        Next
+        Environment.SetEnvironmentVariable("ONEWIRE_KEYS", keys)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Dispose()
+        Environment.SetEnvironmentVariable("ONEWIRE_KEYS", Nothing)
+    End Sub
+
+    ' Runs one operation as the tab's buttons start it and gives the record ProgressChanged reads.
+    Private Function Run(operation As Integer, Optional key As String = "", Optional companyId As String = "", Optional company As String = "",
+                         Optional driverId As String = "", Optional flags As Byte = 0, Optional name As String = "",
+                         Optional quick As Boolean = False, Optional csvPath As String = "") As Object()
+        Return form.iButtonOperation(New List(Of Object) From {operation, "DS9490", "USB1", key, companyId, company, driverId, flags, name, quick, csvPath, "English"})
+    End Function
+
+    Private Sub Connect()
+        Assert.Equal(0, CInt(Run(1)(2)))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectListsBothKeysAndDisconnectEnds()
+        Connect()
+        Assert.Equal({BlankKey, DataKey}, form.ib.iButtonList().OrderBy(Function(k) k).ToArray())
+        Assert.Equal(0, CInt(Run(2)(2)))
+        Assert.False(form.ib.isAdaptorConnected())
+    End Sub
+
+    <Fact>
+    Public Sub ReadingAKeyGivesItsFields()
+        Connect()
+        Assert.Equal(0, CInt(Run(3, DataKey)(2)))
+        Assert.Equal("4kb EEPROM iButton", form.ib.DESCRIPTION)
+        Assert.Equal("Taxi Nord", form.ib.COMPANY)
+        Assert.Equal("A1B2C3", form.ib.COMPANY_ID)
+        Assert.Equal("D00042", form.ib.DRIVER_ID)
+        Assert.True(form.ib.CAN_CLOSE_PREVIOUS_SHIFT)
+        Assert.True(form.ib.COLLECT_DATA)
+        Assert.False(form.ib.OWNER_KEY)
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub FormatThenReadShowsWhatWasEntered(quick As Boolean)
+        Connect()
+        Dim flags As Byte = form.ConfigurationFlags(False, True, True, True, False, True)
+        Assert.Equal(0, CInt(Run(4, BlankKey, "C0FFEE", "Funk Taxi", "D7", flags, "Erika Mustermann", quick)(2)))
+        Assert.Equal(0, CInt(Run(3, BlankKey)(2)))
+        Assert.Equal("Funk Taxi", form.ib.COMPANY)
+        Assert.Equal("C0FFEE", form.ib.COMPANY_ID)
+        Assert.Equal("____D7", form.ib.DRIVER_ID)
+        Assert.Equal("Erika Mustermann", form.ib.FULL_NAME)
+        Assert.True(form.ib.OWNER_KEY)
+        Assert.True(form.ib.AUTO_ERASE_KEY)
+        Assert.False(form.ib.CAN_CLOSE_PREVIOUS_SHIFT)
+    End Sub
+
+    <Fact>
+    Public Sub SaveDataGivesTheHeaderAndOneLineARecord()
+        Connect()
+        Dim csv As String = Run(6, DataKey, csvPath:="data.csv")(4)
+        Dim lines() As String = csv.Split({vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal(form.ib.GoBD_CSV("English"), lines(0))
+        Assert.Equal(4, lines.Length)
+        Assert.StartsWith("TX100042;CAR-0042;D00042;Shift Start;17;", lines(1))
+        Assert.StartsWith("TX100042;CAR-0042;D00042;Normal Trip;", lines(2))
+        Assert.Contains(";Shift End;", lines(3))
+        Assert.True(form.ib.ValidateGoBD(csv, "English"))
+    End Sub
+
+    <Fact>
+    Public Sub EraseKeepsTheHeaderAndDropsTheData()
+        Connect()
+        Run(3, DataKey)
+        Assert.Equal(0, CInt(Run(5, DataKey)(2)))
+        Dim record() As Object = Run(6, DataKey)
+        Assert.Equal(0, CInt(record(2)))
+        Assert.Equal(form.ib.GoBD_CSV("English") & vbNewLine, record(4))
+        Assert.Equal("Taxi Nord", form.ib.COMPANY)
+    End Sub
+
+    <Fact>
+    Public Sub SavedBinaryDataWrittenBackGivesTheSameKey()
+        Connect()
+        Run(3, DataKey)
+        Dim file As String = Path.Combine(keys, "key.bin")
+        CalroNex.fileModule.writeToBinFile(form.ib.exportData(), file)
+        Run(3, BlankKey)
+        Assert.Equal(0, CInt(form.ib.importData(CalroNex.fileModule.readFromBinFile(file))))
+        Assert.Equal(System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey)), System.IO.File.ReadAllBytes(Path.Combine(keys, BlankKey)))
+    End Sub
+
+    <Fact>
+    Public Sub BinaryKeyDataBecomesText()
+        Dim data As String = BitConverter.ToString(System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey)), 64, 162).Replace("-", "")
+        Dim text As String = New GarlaLix.ComiButton().BinToText(data)
+        Assert.Contains("Shift Start", text)
+        Assert.Contains("Normal Trip", text)
+        Assert.Contains("Shift End", text)
+        Assert.DoesNotContain("Pages Skipped", text)
+    End Sub
+
+    <Fact>
+    Public Sub FlagByteHasOneBitABoxAndCollectDataInverted()
+        Assert.Equal(4, form.ConfigurationFlags(False, False, False, False, False, False))
+        Assert.Equal(0, form.ConfigurationFlags(False, False, True, False, False, False))
+        Assert.Equal(63, form.ConfigurationFlags(True, True, False, True, True, True))
+        Assert.Equal(3, form.ConfigurationFlags(True, True, True, False, False, False))
+    End Sub
+
+    <Fact>
+    Public Sub KeyWithAWrongChecksumIsNotRead()
+        Dim image() As Byte = System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey))
+        image(5) = CByte(AscW("X"))
+        System.IO.File.WriteAllBytes(Path.Combine(keys, DataKey), image)
+        Connect()
+        Assert.Equal(6, CInt(Run(3, DataKey)(2)))
+        Assert.Equal(Byte.MaxValue, CByte(Run(6, DataKey)(2)))
+    End Sub
+
+    <Fact>
+    Public Sub NothingRunsWithoutAConnectedAdapter()
+        Assert.Equal(7, CInt(Run(3, DataKey)(2)))
+        Assert.Equal(7, CInt(Run(5, DataKey)(2)))
+        Assert.Equal(Byte.MaxValue, CByte(form.iButtonOperation(New List(Of Object) From {1, "DS9490", "LPT1", "", "", "", "", 0, "", False, "", "English"})(2)))
+        Assert.False(form.ib.isAdaptorConnected())
+    End Sub
+
+End Class
