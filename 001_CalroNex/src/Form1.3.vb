@@ -832,4 +832,107 @@ Partial Public Class Form1
 
 #End Region
 
+#Region "NFC/RFID tab"
+
+    ''' <summary>
+    ''' The card's shift and trip data as a GoBD CSV text, the header in the chosen language; Nothing
+    ''' when the card can't be read.
+    ''' </summary>
+    Friend Function RFID_Card_CSV() As String
+        If rfid.RFID_Card_Info() <> 0 OrElse rfid.RFID_Card_Shift_Data() <> 0 Then Return Nothing
+        Dim csvData As New StringBuilder(rfid.GoBD_CSV(If(languageValue = 1, "Deutsch", "English")) & vbNewLine)
+        rfid.rewind()
+        Do
+            Dim record As Object = rfid.readNext()
+            If record Is Nothing Then Exit Do
+            If TypeOf record Is Byte Then Return Nothing
+            If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then csvData.Append(record.GoBD_CSV() & vbNewLine)
+        Loop
+        Return csvData.ToString
+    End Function
+
+    ''' <summary>
+    ''' ComRFID has no erase of its own: the card is formatted again with the parameters read from it,
+    ''' so its header stays and its shift and trip data are gone.
+    ''' </summary>
+    Friend Function RFID_Card_Erase() As Integer
+        Dim ret As Integer = rfid.RFID_Card_Info()
+        If ret <> 0 Then Return ret
+        Return rfid.RFID_Card_Format(rfid.COMPANY_ID, rfid.COMPANY, rfid.DRIVER_ID, _
+            ConfigurationFlags(rfid.CAN_CLOSE_PREVIOUS_SHIFT, rfid.OWNER_KEY, rfid.COLLECT_DATA, rfid.FULL_NAME <> "", _
+                               rfid.IGNORE_OWNER_CODE, rfid.AUTO_ERASE_KEY), _
+            rfid.FULL_NAME.Replace(vbCr, ""))
+    End Function
+
+    Private Sub RFID_SaveButton_Click(sender As Object, e As EventArgs) Handles RFID_SaveButton.Click
+        Dim filepath As String = askFilePath(New SaveFileDialog(), "csv files (*.csv)|*.csv|All files (*.*)|*.*")
+        If filepath = "" Then Exit Sub
+
+        DisableAPI()
+        ShowAction(Readingdata + "...")
+        Dim csvData As String = RFID_Card_CSV()
+        HideAction()
+        EnableAPI()
+
+        If csvData Is Nothing OrElse saveFile(filepath, csvData, False) <> 0 Then
+            MsgBox(texts(102 + languageValue), MsgBoxStyle.Critical)
+        Else
+            MsgBox(texts(106 + languageValue), MsgBoxStyle.Information)
+        End If
+    End Sub
+
+    Private Sub RFID_EraseButton_Click(sender As Object, e As EventArgs) Handles RFID_EraseButton.Click
+        DisableAPI()
+        ShowAction(Erasing + "...")
+        Dim ret As Integer = RFID_Card_Erase()
+        HideAction()
+        EnableAPI()
+
+        If ret <> 0 Then
+            MsgBox(texts(108 + languageValue), MsgBoxStyle.Critical)
+        Else
+            MsgBox(texts(110 + languageValue), MsgBoxStyle.Information)
+        End If
+    End Sub
+
+    Private Sub RFID_ExportButton_Click(sender As Object, e As EventArgs) Handles RFID_ExportButton.Click
+        Dim filepath As String = askFilePath(New SaveFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
+        If filepath = "" Then Exit Sub
+
+        DisableAPI()
+        ShowAction(Reading + "...")
+        Dim data As String = ""
+        If rfid.RFID_Card_Info() = 0 Then data = rfid.ExportCardData()
+        HideAction()
+        EnableAPI()
+
+        ' ExportCardData gives "" when the card can't be read.
+        If data = "" Then
+            MsgBox(texts(104 + languageValue), MsgBoxStyle.Critical)
+        Else
+            writeToBinFile(data, filepath)
+            MsgBox(texts(112 + languageValue), MsgBoxStyle.Information)
+        End If
+    End Sub
+
+    Private Sub RFID_ImportButton_Click(sender As Object, e As EventArgs) Handles RFID_ImportButton.Click
+        Dim filepath As String = askFilePath(New OpenFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
+        If filepath = "" Then Exit Sub
+
+        DisableAPI()
+        ShowAction(Programming + "...")
+        Dim ret As Integer = rfid.RFID_Card_Info()
+        If ret = 0 Then ret = rfid.ImportCardData(readFromBinFile(filepath))
+        HideAction()
+        EnableAPI()
+
+        If ret <> 0 Then
+            MsgBox(texts(116 + languageValue), MsgBoxStyle.Critical)
+        Else
+            MsgBox(texts(114 + languageValue), MsgBoxStyle.Information)
+        End If
+    End Sub
+
+#End Region
+
 End Class

@@ -1410,6 +1410,8 @@ Public Class ComRFID
 
         Dim CreateEncryptor As MethodInfo = t.GetMethod _
         ("_NewEncryptor", BindingFlags.NonPublic Or BindingFlags.Instance)
+        ' Mono has no _NewEncryptor: encrypt through the reader library there.
+        If CreateEncryptor Is Nothing Then Return Encrypt(strPlainText, key)
         Dim args(4) As Object
         args.SetValue(key, 0)
         args.SetValue(des2.Mode, 1)
