@@ -92,11 +92,14 @@ Public Class ComGPRS
         Try
             Dim client As New System.Net.WebClient
             Dim strUrl As String = ""
+            ' GPRS_SERVER, when set, points at another server than the taximeter data server.
+            Dim server As String = Environment.GetEnvironmentVariable("GPRS_SERVER")
+            If String.IsNullOrEmpty(server) Then server = "https://taxidata.example/"
             If p_serialNumber = "" Then
-                strUrl = "https://taxidata.example/retrieveData.aspx?unm=" & EncodeQueryValue(p_username) & "&pwd=" & EncodeQueryValue(p_password) & "&tpId=" _
+                strUrl = server & "retrieveData.aspx?unm=" & EncodeQueryValue(p_username) & "&pwd=" & EncodeQueryValue(p_password) & "&tpId=" _
                 & EncodeQueryValue(p_tpId) & "&tpIdNo=" & EncodeQueryValue(p_tpIdNo) & "&fmt=" & EncodeQueryValue(p_format) & "&sDate=" & EncodeQueryValue(startDate) & "&eDate=" & EncodeQueryValue(endDate) & "&cols=114"
             Else
-                strUrl = "https://taxidata.example/retrieveData.aspx?unm=" & EncodeQueryValue(p_username) & "&pwd=" & EncodeQueryValue(p_password) & "&sn=" _
+                strUrl = server & "retrieveData.aspx?unm=" & EncodeQueryValue(p_username) & "&pwd=" & EncodeQueryValue(p_password) & "&sn=" _
                 & EncodeQueryValue(p_serialNumber) & "&fmt=" & EncodeQueryValue(p_format) & "&sDate=" & EncodeQueryValue(startDate) & "&eDate=" & EncodeQueryValue(endDate) & "&cols=114"
             End If
             Dim stream As Stream = client.OpenRead(strUrl)
