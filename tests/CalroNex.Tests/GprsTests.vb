@@ -1,7 +1,6 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports Xunit
 
 ' The GPRS tab's download job, through ComGPRS as gprsBackgroundWorker_DoWork calls it, against the
@@ -12,12 +11,9 @@ Public Class GprsTests
     Private ReadOnly server As HttpListener
 
     Public Sub New()
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        server = Servers.Server.Start(port)
-        Environment.SetEnvironmentVariable("GPRS_SERVER", "http://127.0.0.1:" & port & "/")
+        Dim address As String = ""
+        server = TestFolder.StartServer(address)
+        Environment.SetEnvironmentVariable("GPRS_SERVER", address)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,0 +1,88 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+' Update against the stand-in update server, in a folder whose CalroNex.exe is a stand-in
+' application that records how it was started.
+Public Class UpdateTests
+    Implements IDisposable
+
+    Private ReadOnly bin As String = AppDomain.CurrentDomain.BaseDirectory
+    Private ReadOnly folder As String = TestFolder.Create()
+    Private ReadOnly server As HttpListener
+    Private ReadOnly address As String = ""
+    Private ReadOnly startedFile As String = Path.Combine(folder, "started.txt")
+
+    Public Sub New()
+        server = TestFolder.StartServer(address)
+        File.Copy(Path.Combine(bin, "Recorder.exe"), Path.Combine(folder, "CalroNex.exe"))
+        File.WriteAllText(Path.Combine(folder, "notes.txt"), "old notes")
+        File.WriteAllText(Path.Combine(bin, "updates", "notes.txt"), "new notes")
+        Directory.SetCurrentDirectory(folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        server.Stop()
+    End Sub
+
+    ' Update's Form1 as its Form1_Load leaves it for -p "CalroNex.exe;notes.txt;URL://address;".
+    Private Function UpdateForm() As Form
+        Dim form As New Update.Form1()
+        For Each field In {New With {.Name = "downloads", .Value = CObj(New String() {"CalroNex.exe", "notes.txt"})},
+                           New With {.Name = "applicationName", .Value = CObj("CalroNex.exe")},
+                           New With {.Name = "url", .Value = CObj(address)}}
+            GetType(Update.Form1).GetField(field.Name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, field.Value)
+        Next
+        Return form
+    End Function
+
+    Private Sub Click(form As Form, handler As String)
+        GetType(Update.Form1).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {Nothing, EventArgs.Empty})
+    End Sub
+
+    Private Function Started() As String
+        For i As Integer = 1 To 100
+            If File.Exists(startedFile) Then Return File.ReadAllText(startedFile)
+            Threading.Thread.Sleep(100)
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub AnApplicationWithoutALineQuitsAtOnceAndOneWithALineWaits()
+        Dim startInfo As New ProcessStartInfo("mono", """" & Path.Combine(bin, "Update.exe") & """ -p ""Unknown.exe;URL://" & address & ";""")
+        startInfo.UseShellExecute = False
+        Using update As Process = Process.Start(startInfo)
+            Assert.True(update.WaitForExit(20000))
+        End Using
+
+        startInfo.Arguments = """" & Path.Combine(bin, "Update.exe") & """ -p ""CalroNex.exe;URL://" & address & ";"""
+        Using update As Process = Process.Start(startInfo)
+            Assert.False(update.WaitForExit(5000))
+            update.Kill()
+        End Using
+        Assert.Null(Started())
+    End Sub
+
+    <Fact>
+    Public Sub UpdateDownloadsEachNamedFileAndStartsTheApplication()
+        Using form As Form = UpdateForm()
+            Click(form, "UpdateButton_Click")
+        End Using
+        Assert.Equal("new notes", File.ReadAllText(Path.Combine(folder, "notes.txt")))
+        Assert.Equal("started ", Started())
+    End Sub
+
+    <Fact>
+    Public Sub SkipStartsTheApplicationWithSkipUpdate()
+        Using form As Form = UpdateForm()
+            Click(form, "SkipButton_Click")
+        End Using
+        Assert.Equal("started -SkipUpdate", Started())
+        Assert.Equal("old notes", File.ReadAllText(Path.Combine(folder, "notes.txt")))
+    End Sub
+
+End Class
