@@ -83,7 +83,6 @@ Public Class IButtonTests
         Assert.StartsWith("TX100042;CAR-0042;D00042;Shift Start;17;", lines(1))
         Assert.StartsWith("TX100042;CAR-0042;D00042;Normal Trip;", lines(2))
         Assert.Contains(";Shift End;", lines(3))
-        Assert.True(form.ib.ValidateGoBD(csv, "English"))
     End Sub
 
     <Fact>

@@ -126,4 +126,30 @@ Public Class RfidTests
         Assert.Equal(6, form.rfid.RFID_Card_Info())
     End Sub
 
+    <Fact>
+    Public Sub SavedDataKeepsItsSignaturesAndAChangedFieldBreaksItsLine()
+        Dim csv As String = form.RFID_Card_CSV()
+        Dim ib As New GarlaLix.ComiButton()
+        Assert.True(ib.ValidateGoBD(csv, "English"))
+        Assert.Empty(ib.GoBD_Errors)
+
+        Dim changed As String = csv.Replace(";12000;2450;", ";12000;2451;")
+        Assert.False(ib.ValidateGoBD(changed, "English"))
+        Assert.Equal(1, ib.GoBD_Errors.Length)
+        Assert.Contains(";Normal Trip;", ib.GoBD_Errors(0))
+        Assert.False(form.rfid.ValidateGoBD(changed, "English"))
+    End Sub
+
+    <Fact>
+    Public Sub TheCardAsTextGivesItsParametersAndRecords()
+        form.rfid.RFID_Card_Info()
+        Dim text As String = form.rfid.ExportCardDataToString()
+        Assert.Contains("CARD SERIAL: 04536A92C25E80", text)
+        Assert.Contains("COMPANY:    Taxi Sued", text)
+        Assert.Contains("Shift Start", text)
+        Assert.Contains("Normal Trip", text)
+        Assert.Contains("Shift End", text)
+        Assert.DoesNotContain("Pages Skipped", text)
+    End Sub
+
 End Class
