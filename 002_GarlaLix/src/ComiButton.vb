@@ -1519,6 +1519,8 @@ Public Class ComiButton
                     Exit While
                 Else
                     result.Append("Unknown: " & shift.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10))
+                    'readNext() returns a Byte when it can't read on and stays where it is
+                    If TypeOf (shift) Is Byte Then Exit While
                 End If
             Catch ex As Exception
                 result.Append("Exception!!!" & ex.Message & Chr(13) & Chr(10) & Chr(13) & Chr(10))

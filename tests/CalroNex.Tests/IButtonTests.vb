@@ -109,12 +109,19 @@ Public Class IButtonTests
 
     <Fact>
     Public Sub BinaryKeyDataBecomesText()
-        Dim data As String = BitConverter.ToString(System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey)), 64, 162).Replace("-", "")
-        Dim text As String = New GarlaLix.ComiButton().BinToText(data)
+        Dim text As String = form.ib.BinToText(CalroNex.fileModule.readFromBinFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "keydata.bin")))
         Assert.Contains("Shift Start", text)
         Assert.Contains("Normal Trip", text)
         Assert.Contains("Shift End", text)
         Assert.DoesNotContain("Pages Skipped", text)
+    End Sub
+
+    <Fact>
+    Public Sub BinaryDataThatEndsInsideATelegramStops()
+        Dim image As String = BitConverter.ToString(System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey))).Replace("-", "")
+        Dim text As String = Nothing
+        Assert.True(Threading.Tasks.Task.Run(Sub() text = New GarlaLix.ComiButton().BinToText(image)).Wait(20000))
+        Assert.Contains("Unknown: 255", text)
     End Sub
 
     <Fact>
