@@ -864,73 +864,54 @@ Partial Public Class Form1
             rfid.FULL_NAME.Replace(vbCr, ""))
     End Function
 
-    Private Sub RFID_SaveButton_Click(sender As Object, e As EventArgs) Handles RFID_SaveButton.Click
-        Dim filepath As String = askFilePath(New SaveFileDialog(), "csv files (*.csv)|*.csv|All files (*.*)|*.*")
-        If filepath = "" Then Exit Sub
-
+    ''' <summary>
+    ''' Runs a job on the card with the action panel shown and the tabs out of use, then tells its
+    ''' outcome: the text at index failed when the job gives non-zero, else the one at succeeded.
+    ''' </summary>
+    Private Sub RunCardJob(action As String, job As Func(Of Integer), failed As Integer, succeeded As Integer)
         DisableAPI()
-        ShowAction(Readingdata + "...")
-        Dim csvData As String = RFID_Card_CSV()
-        HideAction()
-        EnableAPI()
-
-        If csvData Is Nothing OrElse saveFile(filepath, csvData, False) <> 0 Then
-            MsgBox(texts(102 + languageValue), MsgBoxStyle.Critical)
-        Else
-            MsgBox(texts(106 + languageValue), MsgBoxStyle.Information)
-        End If
-    End Sub
-
-    Private Sub RFID_EraseButton_Click(sender As Object, e As EventArgs) Handles RFID_EraseButton.Click
-        DisableAPI()
-        ShowAction(Erasing + "...")
-        Dim ret As Integer = RFID_Card_Erase()
+        ShowAction(action + "...")
+        Dim ret As Integer = job()
         HideAction()
         EnableAPI()
 
         If ret <> 0 Then
-            MsgBox(texts(108 + languageValue), MsgBoxStyle.Critical)
+            MsgBox(texts(failed + languageValue), MsgBoxStyle.Critical)
         Else
-            MsgBox(texts(110 + languageValue), MsgBoxStyle.Information)
+            MsgBox(texts(succeeded + languageValue), MsgBoxStyle.Information)
         End If
+    End Sub
+
+    Private Sub RFID_SaveButton_Click(sender As Object, e As EventArgs) Handles RFID_SaveButton.Click
+        Dim filepath As String = askFilePath(New SaveFileDialog(), "csv files (*.csv)|*.csv|All files (*.*)|*.*")
+        If filepath = "" Then Exit Sub
+        RunCardJob(Readingdata, Function()
+                                    Dim csvData As String = RFID_Card_CSV()
+                                    Return If(csvData Is Nothing, 1, saveFile(filepath, csvData, False))
+                                End Function, 102, 106)
+    End Sub
+
+    Private Sub RFID_EraseButton_Click(sender As Object, e As EventArgs) Handles RFID_EraseButton.Click
+        RunCardJob(Erasing, AddressOf RFID_Card_Erase, 108, 110)
     End Sub
 
     Private Sub RFID_ExportButton_Click(sender As Object, e As EventArgs) Handles RFID_ExportButton.Click
         Dim filepath As String = askFilePath(New SaveFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
         If filepath = "" Then Exit Sub
-
-        DisableAPI()
-        ShowAction(Reading + "...")
-        Dim data As String = ""
-        If rfid.RFID_Card_Info() = 0 Then data = rfid.ExportCardData()
-        HideAction()
-        EnableAPI()
-
-        ' ExportCardData gives "" when the card can't be read.
-        If data = "" Then
-            MsgBox(texts(104 + languageValue), MsgBoxStyle.Critical)
-        Else
-            writeToBinFile(data, filepath)
-            MsgBox(texts(112 + languageValue), MsgBoxStyle.Information)
-        End If
+        RunCardJob(Reading, Function()
+                                If rfid.RFID_Card_Info() <> 0 Then Return 1
+                                ' ExportCardData gives "" when the card can't be read.
+                                Dim data As String = rfid.ExportCardData()
+                                If data = "" Then Return 1
+                                writeToBinFile(data, filepath)
+                                Return 0
+                            End Function, 104, 112)
     End Sub
 
     Private Sub RFID_ImportButton_Click(sender As Object, e As EventArgs) Handles RFID_ImportButton.Click
         Dim filepath As String = askFilePath(New OpenFileDialog(), "bin files (*.bin)|*.bin|All files (*.*)|*.*")
         If filepath = "" Then Exit Sub
-
-        DisableAPI()
-        ShowAction(Programming + "...")
-        Dim ret As Integer = rfid.RFID_Card_Info()
-        If ret = 0 Then ret = rfid.ImportCardData(readFromBinFile(filepath))
-        HideAction()
-        EnableAPI()
-
-        If ret <> 0 Then
-            MsgBox(texts(116 + languageValue), MsgBoxStyle.Critical)
-        Else
-            MsgBox(texts(114 + languageValue), MsgBoxStyle.Information)
-        End If
+        RunCardJob(Programming, Function() If(rfid.RFID_Card_Info() <> 0, 1, rfid.ImportCardData(readFromBinFile(filepath))), 116, 114)
     End Sub
 
 #End Region
