@@ -668,6 +668,27 @@ Partial Public Class Form1
         RFID_DriverNameTextBox.Enabled = RFID_ExtraInfoCheckBox.Checked
     End Sub
 
+    ''' <summary>
+    ''' The language of a CSV header, after the Language menu.
+    ''' </summary>
+    Private Function CsvLanguage() As String
+        Return If(languageValue = 1, "Deutsch", "English")
+    End Function
+
+    ''' <summary>
+    ''' The GoBD CSV text of a key or card (ComiButton or ComRFID) from where its readNext stands: its
+    ''' GoBD_CSV(lang) header, then one line a shift or trip; Nothing when readNext fails (a Byte).
+    ''' </summary>
+    Private Function GoBD_CSVText(reader As Object, lang As String) As String
+        Dim csvData As New StringBuilder(CStr(reader.GoBD_CSV(lang)) & vbNewLine)
+        Do
+            Dim record As Object = reader.readNext()
+            If record Is Nothing Then Return csvData.ToString
+            If TypeOf record Is Byte Then Return Nothing
+            If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then csvData.Append(record.GoBD_CSV() & vbNewLine)
+        Loop
+    End Function
+
 #Region "i-Button tab"
 
     ''' <summary>
@@ -692,7 +713,7 @@ Partial Public Class Form1
         bgwInfo.data.Add(driverNameTextBox.Text.Replace(vbCr, ""))
         bgwInfo.data.Add(quick)
         bgwInfo.data.Add(filepath)
-        bgwInfo.data.Add(If(languageValue = 1, "Deutsch", "English"))
+        bgwInfo.data.Add(CsvLanguage())
         ibuttonBackgroundWorker.RunWorkerAsync(bgwInfo)
     End Sub
 
@@ -710,7 +731,7 @@ Partial Public Class Form1
     ''' </summary>
     Friend Function iButtonOperation(args As List(Of Object)) As Object()
         Dim err As Byte = 0
-        Dim csvData As New StringBuilder
+        Dim csvData As String = Nothing
 
         Try
             ' Erase keeps the key and the sizes that its read found.
@@ -732,23 +753,14 @@ Partial Public Class Form1
                     err = ib.ClearAllData()
                 Case 6
                     ' ProgressChanged takes only 255 as a failure of this operation.
-                    If ib.ReadParameters() <> 0 OrElse ib.readAllData() <> 0 Then Return New Object() {args(0), ib, Byte.MaxValue, args(10), ""}
-                    csvData.Append(ib.GoBD_CSV(args(11)) & vbNewLine)
-                    Do
-                        Dim record As Object = ib.readNext()
-                        If record Is Nothing Then Exit Do
-                        If TypeOf record Is Byte Then
-                            err = record
-                            Exit Do
-                        End If
-                        If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then csvData.Append(record.GoBD_CSV() & vbNewLine)
-                    Loop
+                    If ib.ReadParameters() = 0 AndAlso ib.readAllData() = 0 Then csvData = GoBD_CSVText(ib, args(11))
+                    If csvData Is Nothing Then err = Byte.MaxValue
             End Select
         Catch ex As Exception
             err = Byte.MaxValue
         End Try
 
-        Return New Object() {args(0), ib, err, args(10), csvData.ToString}
+        Return New Object() {args(0), ib, err, args(10), If(csvData, "")}
     End Function
 
     Private Sub connectButton_Click(sender As Object, e As EventArgs) Handles connectButton.Click
@@ -835,20 +847,12 @@ Partial Public Class Form1
 #Region "NFC/RFID tab"
 
     ''' <summary>
-    ''' The card's shift and trip data as a GoBD CSV text, the header in the chosen language; Nothing
-    ''' when the card can't be read.
+    ''' The card's shift and trip data as a GoBD CSV text; Nothing when the card can't be read.
     ''' </summary>
     Friend Function RFID_Card_CSV() As String
         If rfid.RFID_Card_Info() <> 0 OrElse rfid.RFID_Card_Shift_Data() <> 0 Then Return Nothing
-        Dim csvData As New StringBuilder(rfid.GoBD_CSV(If(languageValue = 1, "Deutsch", "English")) & vbNewLine)
         rfid.rewind()
-        Do
-            Dim record As Object = rfid.readNext()
-            If record Is Nothing Then Exit Do
-            If TypeOf record Is Byte Then Return Nothing
-            If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then csvData.Append(record.GoBD_CSV() & vbNewLine)
-        Loop
-        Return csvData.ToString
+        Return GoBD_CSVText(rfid, CsvLanguage())
     End Function
 
     ''' <summary>

@@ -168,21 +168,26 @@ Namespace com.dalsemi.onewire.container
             Return False
         End Function
 
+        ' The bank's memory, once start and length are seen to lie inside it.
+        Private Function Memory(ByVal startAddr As Integer, ByVal len As Integer) As Byte()
+            Dim bytes As Byte() = If(image Is Nothing, scratchpad, File.ReadAllBytes(image))
+            If startAddr < 0 OrElse startAddr + len > bytes.Length Then Throw New IOException("Past the end of the memory bank")
+            Return bytes
+        End Function
+
         Public Sub read(ByVal startAddr As Integer, ByVal readContinue As Boolean, ByVal readBuf As SByte(), ByVal offset As Integer, ByVal len As Integer)
-            Dim memory As Byte() = If(image Is Nothing, scratchpad, File.ReadAllBytes(image))
-            If startAddr < 0 OrElse startAddr + len > memory.Length Then Throw New IOException("Read past the end of the memory bank")
+            Dim bytes As Byte() = Memory(startAddr, len)
             For i As Integer = 0 To len - 1
-                readBuf(offset + i) = CSByte(If(memory(startAddr + i) > 127, CInt(memory(startAddr + i)) - 256, memory(startAddr + i)))
+                readBuf(offset + i) = CSByte(CInt(bytes(startAddr + i)) - If(bytes(startAddr + i) > 127, 256, 0))
             Next
         End Sub
 
         Public Sub write(ByVal startAddr As Integer, ByVal writeBuf As SByte(), ByVal offset As Integer, ByVal len As Integer)
-            Dim memory As Byte() = If(image Is Nothing, scratchpad, File.ReadAllBytes(image))
-            If startAddr < 0 OrElse startAddr + len > memory.Length Then Throw New IOException("Write past the end of the memory bank")
+            Dim bytes As Byte() = Memory(startAddr, len)
             For i As Integer = 0 To len - 1
-                memory(startAddr + i) = CByte(writeBuf(offset + i) And &HFF)
+                bytes(startAddr + i) = CByte(writeBuf(offset + i) And &HFF)
             Next
-            If image IsNot Nothing Then File.WriteAllBytes(image, memory)
+            If image IsNot Nothing Then File.WriteAllBytes(image, bytes)
         End Sub
     End Class
 
