@@ -117,6 +117,7 @@ Public Class ComGPRS
                 Dim charCount As Integer = decoder.GetChars(bytes, 0, iBytesRead, chars, 0)
                 contents.Append(chars, 0, charCount)
             End While
+            stream.Close()
             data = contents.ToString()
             p_data = data.Split(CChar(Environment.NewLine))
             For i As Integer = 0 To p_data.Length - 1

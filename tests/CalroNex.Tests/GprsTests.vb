@@ -73,7 +73,7 @@ Public Class GprsTests
 
     <Fact>
     Public Sub DownloadByTpidGivesTheRowsWithTheTpidNumber()
-        Dim gprs As GarlaLix.ComGPRS = Download("secret", {"hb", "1043"}, #12/1/2026#, #12/1/2026#)
+        Dim gprs As GarlaLix.ComGPRS = Download("secret", {"hb", "143"}, #12/1/2026#, #12/1/2026#)
         Dim records As List(Of Object) = ReadAll(gprs)
         Assert.Equal(4, records.Count)
         Dim start As GarlaLix.ComShift = Assert.IsType(Of GarlaLix.ComShift)(records(0))
@@ -81,6 +81,15 @@ Public Class GprsTests
         Assert.Equal("Normal Trip", CType(records(1), GarlaLix.ComTrip).DATA_TYPE)
         Assert.Equal("Shift End", CType(records(3), GarlaLix.ComShift).DATA_TYPE)
         Assert.Equal("202", CType(records(3), GarlaLix.ComShift).SHIFT_SERIAL)
+    End Sub
+
+    ' The tab downloads again and again in one session: each download is answered.
+    <Fact>
+    Public Sub ThreeDownloadsInARowAreEachAnswered()
+        For Each taxi As String() In {({"3021001"}), ({"3021002"}), ({"HB", "142"})}
+            Dim records As List(Of Object) = ReadAll(Download("secret", taxi, #11/28/2026#, #11/30/2026#))
+            Assert.Equal(If(taxi(0) = "3021002", "3021002", "3021001"), CType(records(0), GarlaLix.ComShift).TAXI_SERIAL)
+        Next
     End Sub
 
     <Fact>
