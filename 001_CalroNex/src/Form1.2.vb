@@ -143,16 +143,15 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Applies the language that ChangeLanguage saved in settings.ini, fills the adapter list and shows the
+    ''' Applies the language that ChangeLanguage saved in settings.ini (English where none is saved), fills the adapter list and shows the
     ''' extra controls when the program is started with -extra.
     ''' </summary>
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim settings() As String = loadFile(Directory.GetCurrentDirectory() + "\settings.ini").Split(New String() {vbNewLine}, StringSplitOptions.None)
-        If settings.Length > 1 AndAlso settings(0) = "[Language]" AndAlso settings(1) = "1" Then
-            ChangeLanguage(1)
-            EnglishToolStripMenuItem.Checked = False
-            DeutschToolStripMenuItem.Checked = True
-        End If
+        Dim language As Integer = If(settings.Length > 1 AndAlso settings(0) = "[Language]" AndAlso settings(1) = "1", 1, 0)
+        ChangeLanguage(language)
+        EnglishToolStripMenuItem.Checked = (language = 0)
+        DeutschToolStripMenuItem.Checked = (language = 1)
 
         adapterComboBox.Items.AddRange(ib.getAdapterList())
         If adapterComboBox.Items.Count > 0 Then adapterComboBox.SelectedIndex = 0

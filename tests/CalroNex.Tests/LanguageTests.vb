@@ -10,8 +10,11 @@ Public Class LanguageTests
     Public Sub LanguageChosenInTheMenuIsShownAtTheNextStart()
         Directory.SetCurrentDirectory(TestFolder.Create())
 
+        ' No settings.ini: English, with the NFC/RFID read button's own tooltip.
         Using form As New CalroNex.Form1()
             form.Show()
+            Assert.Equal("Read NFC/RFID card info.", form.ToolTip1.GetToolTip(form.RFID_Card_ReadButton))
+            Assert.True(form.EnglishToolStripMenuItem.Checked)
             form.DeutschToolStripMenuItem.PerformClick()
         End Using
 
@@ -21,6 +24,14 @@ Public Class LanguageTests
             Assert.Equal("Firmenname", form.companyNameLabel.Text)
             Assert.True(form.DeutschToolStripMenuItem.Checked)
             Assert.False(form.EnglishToolStripMenuItem.Checked)
+            form.EnglishToolStripMenuItem.PerformClick()
+        End Using
+
+        Using form As New CalroNex.Form1()
+            form.Show()
+            Assert.Equal("Connect", form.connectButton.Text)
+            Assert.Equal("Read NFC/RFID card info.", form.ToolTip1.GetToolTip(form.RFID_Card_ReadButton))
+            Assert.False(form.DeutschToolStripMenuItem.Checked)
         End Using
     End Sub
 
