@@ -105,6 +105,21 @@ static file_t *find_file(uint8_t id) {
     return NULL;
 }
 
+/* Select Application: AID 000000 is PICC level. Gives the status byte. */
+static uint8_t select_app(const uint8_t *aid) {
+    authenticated = 0;
+    if (!memcmp(aid, "\0\0\0", 3)) { selected = -1; return 0x00; }
+    if (find_app(aid) < 0) return 0xA0;
+    selected = find_app(aid);
+    return 0x00;
+}
+
+/* Get Application IDs: the AIDs one after another. Gives their length. */
+static int list_apps(uint8_t *out) {
+    for (int a = 0; a < card.napps; a++) memcpy(out + 3 * a, card.apps[a].aid, 3);
+    return 3 * card.napps;
+}
+
 static uint32_t le24(const uint8_t *p) { return p[0] | p[1] << 8 | p[2] << 16; }
 
 /* DES for an 8-byte key, two-key triple DES for a 16-byte key, block by block. */
@@ -190,14 +205,10 @@ static int native(const uint8_t *cmd, int len, uint8_t *out) {
         }
         out[0] = 0x1C; return 1;
     case 0x6A:
-        for (int a = 0; a < card.napps; a++) memcpy(data + 3 * a, card.apps[a].aid, 3);
-        return 1 + 3 * card.napps;
+        return 1 + list_apps(data);
     case 0x5A:
         if (len != 4) { out[0] = 0x7E; return 1; }
-        authenticated = 0;
-        if (!memcmp(cmd + 1, "\0\0\0", 3)) { selected = -1; return 1; }
-        if (find_app(cmd + 1) < 0) { out[0] = 0xA0; return 1; }
-        selected = find_app(cmd + 1);
+        out[0] = select_app(cmd + 1);
         return 1;
     case 0x6F:
         if (selected < 0) { out[0] = 0x9D; return 1; }
@@ -241,16 +252,12 @@ static int wrapped(const uint8_t *cmd, int len, uint8_t *out) {
     const uint8_t *data = cmd + 5;
     switch (cmd[1]) {
     case 0x6A:
-        for (int a = 0; a < card.napps; a++) memcpy(out + 3 * a, card.apps[a].aid, 3);
-        count = 3 * card.napps;
+        count = list_apps(out);
         break;
     case 0x5A:
         count = 0;
         authenticated = 0;
-        if (n != 3) status = 0x7E;
-        else if (!memcmp(data, "\0\0\0", 3)) selected = -1;
-        else if (find_app(data) < 0) status = 0xA0;
-        else selected = find_app(data);
+        status = n != 3 ? 0x7E : select_app(data);
         break;
     case 0xCA:
         count = 0;
