@@ -21,6 +21,7 @@ Public Class UpdateTests
         File.Copy(Path.Combine(bin, "Recorder.exe"), Path.Combine(folder, "CalroNex.exe"))
         File.WriteAllText(Path.Combine(folder, "notes.txt"), "old notes")
         File.WriteAllText(Path.Combine(bin, "updates", "notes.txt"), "new notes")
+        File.Copy(Path.Combine(bin, "Recorder.exe"), Path.Combine(bin, "updates", "CalroNex.exe"), True)
         Directory.SetCurrentDirectory(folder)
     End Sub
 
@@ -29,9 +30,9 @@ Public Class UpdateTests
     End Sub
 
     ' Update's Form1 as its Form1_Load leaves it for -p "CalroNex.exe;notes.txt;URL://address;".
-    Private Function UpdateForm() As Form
+    Private Function UpdateForm(Optional second As String = "notes.txt") As Form
         Dim form As New Update.Form1()
-        For Each field In {New With {.Name = "downloads", .Value = CObj(New String() {"CalroNex.exe", "notes.txt"})},
+        For Each field In {New With {.Name = "downloads", .Value = CObj(New String() {"CalroNex.exe", second})},
                            New With {.Name = "applicationName", .Value = CObj("CalroNex.exe")},
                            New With {.Name = "url", .Value = CObj(address)}}
             GetType(Update.Form1).GetField(field.Name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, field.Value)
@@ -74,6 +75,25 @@ Public Class UpdateTests
         End Using
         Assert.Equal("new notes", File.ReadAllText(Path.Combine(folder, "notes.txt")))
         Assert.Equal("started ", Started())
+    End Sub
+
+    <Fact>
+    Public Sub AFileTheServerDoesNotHaveIsToldAndTheApplicationIsNotStarted()
+        Dim told As Boolean = False
+        Using form As Form = UpdateForm("missing.txt"), closer As New Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                            If box.Text = "Error" Then
+                                                told = True
+                                                box.Close()
+                                            End If
+                                        Next
+                                    End Sub
+            closer.Start()
+            Click(form, "UpdateButton_Click")
+        End Using
+        Assert.True(told)
+        Assert.Null(Started())
     End Sub
 
     <Fact>
