@@ -76,7 +76,7 @@ Partial Public Class Form1
                                                "Read i-Button data Error!", "Lesen i-Button Datenfehler", _
                                                "i-Button Read data successfully!", "i-Button Daten erfolgreich gelesen", _
                                                "Device Name:", "Gerätename:", _
-                                               "Device Model:", "Gerätename:", _
+                                               "Device Model:", "Gerätemodell:", _
                                                "NFC/RFID Card Serial:", "NFC/RFID-Karte Seriell:", _
                                                "Save data from NFC/RFID To file.", "Speichern von Daten aus NFC/RFID auf Datei.", _
                                                "Erase shift and trip data from NFC/RFID", "Löschen von Schicht- und Fahrtdaten aus NFC/RFID", _

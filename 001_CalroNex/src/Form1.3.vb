@@ -433,7 +433,8 @@ Partial Public Class Form1
         connectionGroupBox.Text = texts(0 + value)
         selectAdapterLabel.Text = texts(2 + value)
         selectPortLabel.Text = texts(4 + value)
-        connectButton.Text = texts(6 + value)
+        ' A connected adapter keeps its Disconnect caption, which connectButton_Click reads.
+        connectButton.Text = texts(If(connectButton.Text = Disconnect, 66, 6) + value)
 
         selectiButtonLabel.Text = texts(8 + value)
         ibuttonInfoLabel.Text = texts(10 + value)
@@ -453,7 +454,7 @@ Partial Public Class Form1
         quickFormatButton.Text = texts(38 + value)
 
         ToolStripStatusLabel1.Text = texts(40 + value)
-        ToolStripStatusLabel2.Text = texts(42 + value)
+        ToolStripStatusLabel2.Text = texts(If(ToolStripStatusLabel2.Text = Connected, 52, 42) + value)
 
         ToolTip1.SetToolTip(readiButtonButton, texts(44 + value))
         ToolTip1.SetToolTip(SaveBinDataButton, texts(46 + value))
@@ -481,7 +482,8 @@ Partial Public Class Form1
         iButtonReaddatasuccessfully = texts(84 + value)
 
         RFID_GroupBox1.Text = texts(0 + value)
-        NFC_RFID_ConnectButton.Text = texts(68 + value)
+        ' A connected reader keeps its Disconnect caption (texts 66 or 67), which NFC_RFID_ConnectButton_Click reads.
+        NFC_RFID_ConnectButton.Text = texts(If(NFC_RFID_ConnectButton.Text = texts(66) OrElse NFC_RFID_ConnectButton.Text = texts(67), 66, 68) + value)
         RFID_DeviceNameLabel.Text = texts(86 + value)
         RFID_DeviceVersionLabel.Text = texts(88 + value)
         RFID_Card_SerialLabel.Text = texts(90 + value)

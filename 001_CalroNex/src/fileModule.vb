@@ -62,7 +62,7 @@ Module fileModule
 
         RijndaelAlg.Key = New System.Text.UnicodeEncoding().GetBytes("KEY_PLACEHOLDER!")
         RijndaelAlg.IV = New System.Text.UnicodeEncoding().GetBytes("@ncrypt1")
-        RijndaelAlg.Padding = PaddingMode.None
+        RijndaelAlg.Padding = PaddingMode.PKCS7
 
         Dim base64Str() As Byte = Convert.FromBase64String(data)
 
@@ -92,7 +92,7 @@ Module fileModule
             End If
             str.Write(data)
         Catch ex As Exception
-            Dim Message As String = ex.Message
+            Throw
         Finally
             If str IsNot Nothing Then
                 str.Close()
@@ -197,14 +197,20 @@ Module fileModule
                 End If
                 offset = offset + r
                 lng = lng - r
+                If lng = 0 Then
+                    ReDim Preserve mas(mas.Length * 2 - 1)
+                    lng = mas.Length - offset
+                End If
             End While
-            Dim FSC As New FileStream("temp.txt", FileMode.Create, FileAccess.ReadWrite)
+            Dim tempPath As String = Path.GetTempFileName()
+            Dim FSC As New FileStream(tempPath, FileMode.Create, FileAccess.ReadWrite)
             FSC.Write(mas, 0, offset)
             FSC.Position = 0
             str = loadFile(FSC)
             webStream.Close()
+            resp.Close()
             FSC.Close()
-            File.Delete("temp.txt")
+            File.Delete(tempPath)
 
         Catch ex As Exception
         End Try

@@ -35,4 +35,21 @@ Public Class LanguageTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AConnectedReaderStaysConnectedAcrossALanguageChange()
+        Directory.SetCurrentDirectory(TestFolder.Create())
+        Using form As New CalroNex.Form1()
+            form.Show()
+            form.ApiTabControl.SelectedTab = form.NFC_RFID_TabPage
+            form.NFC_RFID_ConnectButton.PerformClick()
+            form.DeutschToolStripMenuItem.PerformClick()
+            Assert.Equal("Trennen", form.NFC_RFID_ConnectButton.Text)
+            Assert.Equal("Verbunden", form.ToolStripStatusLabel2.Text)
+
+            form.NFC_RFID_ConnectButton.PerformClick()
+            Assert.False(form.RFID_GroupBox2.Enabled)
+            Assert.Equal("Verbinden", form.NFC_RFID_ConnectButton.Text)
+        End Using
+    End Sub
+
 End Class

@@ -69,6 +69,13 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub AFileOfMoreThanAHundredKilobytesIsReadWhole()
+        Dim text As String = String.Join(vbCrLf, Enumerable.Range(1, 20000).Select(Function(i) "App" & i & ".exe;1.0." & i & ";"))
+        File.WriteAllText(Path.Combine(bin, "updates", "long.txt"), text)
+        Assert.Equal(text, CalroNex.fileModule.readWebFile(address & "long.txt"))
+    End Sub
+
+    <Fact>
     Public Sub UpdateDownloadsEachNamedFileAndStartsTheApplication()
         Using form As Form = UpdateForm()
             Click(form, "UpdateButton_Click")
