@@ -102,23 +102,23 @@ Public Class ComGPRS
                 strUrl = server & "retrieveData.aspx?unm=" & EncodeQueryValue(p_username) & "&pwd=" & EncodeQueryValue(p_password) & "&sn=" _
                 & EncodeQueryValue(p_serialNumber) & "&fmt=" & EncodeQueryValue(p_format) & "&sDate=" & EncodeQueryValue(startDate) & "&eDate=" & EncodeQueryValue(endDate) & "&cols=114"
             End If
-            Dim stream As Stream = client.OpenRead(strUrl)
-            client.Dispose()
-            client = Nothing
-            Dim contents As New System.Text.StringBuilder
-            Dim decoder As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
-            While True
-                'Read the downloaded data
-                Dim bytes(4096) As Byte
-                Dim iBytesRead As Integer = stream.Read(bytes, 0, bytes.Length)
+            Using stream As Stream = client.OpenRead(strUrl)
+                client.Dispose()
+                client = Nothing
+                Dim contents As New System.Text.StringBuilder
+                Dim decoder As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
+                While True
+                    'Read the downloaded data
+                    Dim bytes(4096) As Byte
+                    Dim iBytesRead As Integer = stream.Read(bytes, 0, bytes.Length)
 
-                If iBytesRead <= 0 Then Exit While
-                Dim chars(decoder.GetCharCount(bytes, 0, iBytesRead) - 1) As Char
-                Dim charCount As Integer = decoder.GetChars(bytes, 0, iBytesRead, chars, 0)
-                contents.Append(chars, 0, charCount)
-            End While
-            stream.Close()
-            data = contents.ToString()
+                    If iBytesRead <= 0 Then Exit While
+                    Dim chars(decoder.GetCharCount(bytes, 0, iBytesRead) - 1) As Char
+                    Dim charCount As Integer = decoder.GetChars(bytes, 0, iBytesRead, chars, 0)
+                    contents.Append(chars, 0, charCount)
+                End While
+                data = contents.ToString()
+            End Using
             p_data = data.Split(CChar(Environment.NewLine))
             For i As Integer = 0 To p_data.Length - 1
                 p_data(i) = p_data(i).Replace(vbLf, "").Replace(vbCr, "")
@@ -188,7 +188,8 @@ Public Class ComGPRS
                     record = New ComTrip(pieces)
             End Select
         Catch ex As Exception
-            record.setValid(False)
+            'record is still a plain Object when the line could not be made into a record
+            If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then record.setValid(False)
             p_currentIndex += 1
             Return CByte(255)
         End Try

@@ -358,7 +358,7 @@ Public Class ComRFID
             Return Convert.ToBoolean((pConfigurationFlags And &H2) / CDbl(&H2))
         End Get
         Protected Friend Set(value As Boolean)
-            p_DriversKey = (pConfigurationFlags And &HFD) Or ((value And 1) << 1)
+            pConfigurationFlags = pConfigurationFlags And CByte(&HFD) Or ((value And 1) << 1)
         End Set
     End Property
     Property COLLECT_DATA() As Boolean
@@ -800,7 +800,7 @@ Public Class ComRFID
 
         val1 = ConvertHexToByteArray(id)
         val2 = ConvertHexToByteArray(settings)
-        val3 = ConvertHexToByteArray(convertByteToHex(settings))
+        val3 = ConvertHexToByteArray(convertByteToHex(files))
         ReDim cmd(0 + 1 + val1.Length + val2.Length + val3.Length - 1)
 
         cmd(0) = RFID_COMMANDS.Create_Application
@@ -947,6 +947,8 @@ Public Class ComRFID
             intStatus += APDU_CreateFile(2, "04E1", "00", "EEEE", "FE0D00")
         ElseIf Card_Size = "2kB" Then
             intStatus += APDU_CreateFile(2, "04E1", "00", "EEEE", "FE0500")
+        ElseIf Card_Size = "1kB" Then
+            intStatus += APDU_CreateFile(2, "04E1", "00", "EEEE", "FE0100")
         End If
 
         Return intStatus
@@ -1120,7 +1122,7 @@ Public Class ComRFID
         intStatus = 0
 
 
-        cmd = ConvertHexToByteArray("3D" & id & offset & len & data)
+        cmd = ConvertHexToByteArray("3D" & convertByteToHex(id) & offset & len & data)
 
         str = SendCommand(cmd, cmd.Length)
 
@@ -1709,7 +1711,7 @@ Public Class ComRFID
             pNextWriteAddress = ConvertHexToUShort(pMilavioInfo.Substring(pos, 4))
             pos += 4
 
-            pDeviceOfLastErase = pMilavioInfo.Substring(pos, 12)
+            pDeviceOfLastErase = convertHexToString(pMilavioInfo.Substring(pos, 12))
             pos += 12
             pDateOfLastErase = New DateTime(ConvertHexToByte(pMilavioInfo.Substring(pos, 2)) + 2000, _
                                             ConvertHexToByte(pMilavioInfo.Substring(pos + 2, 2)), _
@@ -1941,6 +1943,8 @@ Public Class ComRFID
             firstWriteAddress = 13 * 16
         End If
 
+        'Card_Size sets pTotalMemory from the card info read last
+        Dim cardSize As String = Card_Size
         Dim shiftDataLength As Integer = pTotalMemory - firstWriteAddress
 
         Dim cmpId As String = companyId.PadLeft(6, Chr(0)).Substring(0, 6)
@@ -2079,6 +2083,8 @@ Public Class ComRFID
                     Exit While
                 Else
                     result.Append("Unknown: " & obj.ToString & vbCrLf & vbCrLf)
+                    'readNext() returns a Byte when it can't read on and stays where it is
+                    If TypeOf obj Is Byte Then Exit While
                 End If
             Catch ex As Exception
                 result.Append("Exception!!!" & ex.Message & vbCrLf & vbCrLf)

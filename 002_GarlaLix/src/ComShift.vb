@@ -365,9 +365,9 @@ Public Class ComShift
 
     Public ReadOnly Property FIRMWARE_VERSION() As String Implements _ComShift.FIRMWARE_VERSION
         Get
-            ' The major part is pfCRC / 100 converted with CInt, and the minor part is the
-            ' remainder as two digits: 104 gives "1.04".
-            Return CInt(pfCRC / 100) & "." & (pfCRC Mod 100).ToString.PadLeft(2, "0"c)
+            ' The major part is pfCRC \ 100, and the minor part is the remainder as two digits: 104
+            ' gives "1.04", 152 gives "1.52".
+            Return (pfCRC \ 100) & "." & (pfCRC Mod 100).ToString.PadLeft(2, "0"c)
         End Get
     End Property
 
@@ -641,14 +641,14 @@ Public Class ComShift
     End Property
 
     ''' <summary>
-    ''' Any byte triple that is not a valid year, month and day yields 1 January 2000 instead of an
-    ''' exception.
+    ''' The three bytes are BCD YYMMDD past 2000. Any triple that is not a valid BCD date yields
+    ''' 1 January 2000 instead of an exception.
     ''' </summary>
     Public ReadOnly Property SEALING_DATE() As DateTime Implements _ComShift.SEALING_DATE
         Get
             Dim dt As DateTime = New DateTime(2000, 1, 1)
             Try
-                dt = New DateTime(pSealingDate(0), pSealingDate(1), pSealingDate(2))
+                dt = New DateTime(2000 + CInt(Hex(pSealingDate(0))), CInt(Hex(pSealingDate(1))), CInt(Hex(pSealingDate(2))))
             Catch ex As Exception
 
             End Try
@@ -713,14 +713,14 @@ Public Class ComShift
     End Property
 
     ''' <summary>
-    ''' Any byte triple that is not a valid year, month and day yields 1 January 2000 instead of an
-    ''' exception.
+    ''' The three bytes are BCD YYMMDD past 2000. Any triple that is not a valid BCD date yields
+    ''' 1 January 2000 instead of an exception.
     ''' </summary>
     Public ReadOnly Property PROGRAM_DATE() As DateTime Implements _ComShift.PROGRAM_DATE
         Get
             Dim dt As DateTime = New DateTime(2000, 1, 1)
             Try
-                dt = New DateTime(pProgramDate(0), pProgramDate(1), pProgramDate(2))
+                dt = New DateTime(2000 + CInt(Hex(pProgramDate(0))), CInt(Hex(pProgramDate(1))), CInt(Hex(pProgramDate(2))))
             Catch ex As Exception
 
             End Try
@@ -1084,17 +1084,17 @@ Public Class ComShift
         start = start + 2
 
         For i As Integer = 0 To pPersent.Length - 1
-            pPersent(i) = ConvertHexToByte(data.Substring(start, 4))
+            pPersent(i) = ConvertHexToUShort(data.Substring(start, 4))
             start = start + 4
         Next
 
         For i As Integer = 0 To pCash_Vat.Length - 1
-            pCash_Vat(i) = ConvertHexToByte(data.Substring(start, 8))
+            pCash_Vat(i) = ConvertHexToUInteger(data.Substring(start, 8))
             start = start + 8
         Next
 
         For i As Integer = 0 To pCredit_Vat.Length - 1
-            pCredit_Vat(i) = ConvertHexToByte(data.Substring(start, 8))
+            pCredit_Vat(i) = ConvertHexToUInteger(data.Substring(start, 8))
             start = start + 8
         Next
 
@@ -1230,6 +1230,8 @@ Public Class ComShift
         sb.Append(VAT_LIST(7) & Environment.NewLine)
         sb.Append(("VAT_LIST(8): ").PadRight(13))
         sb.Append(VAT_LIST(8) & Environment.NewLine)
+        sb.Append(("VAT_LIST(9): ").PadRight(13))
+        sb.Append(VAT_LIST(9) & Environment.NewLine)
         sb.Append(Environment.NewLine)
 
         sb.Append(("GPS_START_POSITION: ").PadRight(20))

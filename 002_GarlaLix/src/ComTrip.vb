@@ -954,9 +954,9 @@ Public Class ComTrip
     End Sub
 
     ''' <summary>
-    ''' Layout after the 'C' tag: an organisation byte, a 2-byte receipt number, and a 20-byte card
-    ''' field of which 19 bytes are read as text. Then come 2 expiration bytes, 1 reserved byte, and
-    ''' the checksum at digits 52–53. A wrong tag or checksum clears validity.
+    ''' Layout after the 'C' tag: an organisation byte, a 2-byte receipt number, and a 19-byte card
+    ''' number read as text. Then come 2 expiration bytes, 1 reserved byte, and the checksum at
+    ''' digits 52–53 over all before it. A wrong tag or checksum clears validity.
     ''' </summary>
     Friend Sub addCreditCardData(ByVal data As String)
         Dim offsett As Integer = 0
@@ -967,7 +967,7 @@ Public Class ComTrip
             pCreditCardReceiptNumber = ConvertHexToUShort(data.Substring(offsett, 4))
             offsett += (2 * 2)
             pCreditCardNumber = convertHexToString(data.Substring(offsett, 19 * 2))
-            offsett += (20 * 2)
+            offsett += (19 * 2)
             ' Each byte is written as its decimal value and the two are joined, so 12 and 25 give
             ' "1225".
             pCreditCardExpiration = CStr(ConvertHexToByte(data.Substring(offsett, 2))) + _
@@ -1150,11 +1150,11 @@ Public Class ComTrip
         For i As Integer = 0 To TARIFF_MASKS.Length - 1
             ' Mask and starting tariff bytes are shown as characters.
             strTrip.Append("TARIFF " + CStr(i + 1) + " MASK: ".PadRight(36) + CStr(Chr(TARIFF_MASKS(i))) + Environment.NewLine)
-            strTrip.Append("TARIFF " + CStr(i + 1) + " TIME VALUE: ".PadRight(36) + CDbl(TARIFF_TIME_VALUE(i) / (DECIMALS * 10)).ToString("0.00") + Environment.NewLine)
-            strTrip.Append("TARIFF " + CStr(i + 1) + " DISTANCE VALUE: ".PadRight(36) + CDbl(TARIFF_DISTANCE_VALUE(i) / (DECIMALS * 10)).ToString("0.00") + Environment.NewLine)
+            strTrip.Append("TARIFF " + CStr(i + 1) + " TIME VALUE: ".PadRight(36) + CDbl(TARIFF_TIME_VALUE(i) / (10 ^ DECIMALS)).ToString("0.00") + Environment.NewLine)
+            strTrip.Append("TARIFF " + CStr(i + 1) + " DISTANCE VALUE: ".PadRight(36) + CDbl(TARIFF_DISTANCE_VALUE(i) / (10 ^ DECIMALS)).ToString("0.00") + Environment.NewLine)
         Next
         strTrip.Append("STARTING TARIFF: ".PadRight(36) + CStr(Chr(STARTING_TARIFF)) + Environment.NewLine)
-        strTrip.Append("INITIAL FEE: ".PadRight(36) + CDbl(INITIAL_FEE / (DECIMALS * 10)).ToString("0.00") + Environment.NewLine)
+        strTrip.Append("INITIAL FEE: ".PadRight(36) + CDbl(INITIAL_FEE / (10 ^ DECIMALS)).ToString("0.00") + Environment.NewLine)
         strTrip.Append(Environment.NewLine)
         strTrip.Append("--------------------------------------------------------------")
         strTrip.Append(Environment.NewLine)

@@ -545,6 +545,8 @@ Public Class ComiButton
         End If
 
         Dim RetVal As Byte = 0
+        'the used area ends where the next write would have gone
+        Dim usedEnd As UInt16 = pNextWriteAddress
 
         '*** ClearToNextAddress ***
         Try
@@ -580,7 +582,7 @@ Public Class ComiButton
             If RetVal = 0 Then
 
                 For j As Integer = 0 To 2
-                    RetVal = clear(p_FirstDataAddress, NEXT_WRITE_ADDRESS - p_FirstDataAddress)
+                    RetVal = clear(p_FirstDataAddress, usedEnd - p_FirstDataAddress)
                     If RetVal = 0 Then Exit For
                 Next
                 If RetVal <> 0 Then Return 4
@@ -1345,6 +1347,7 @@ Public Class ComiButton
         Try
             'free COM-Port
             adapter.endExclusive()
+            adapter.freePort()
             Threading.Thread.Sleep(50)
             connected = False
         Catch ex As Exception

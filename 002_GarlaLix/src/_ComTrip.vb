@@ -136,6 +136,6 @@ Public Interface _ComTrip
     ReadOnly Property TARIFF_DISTANCE_VALUE() As UInt16()
     <DispId(72)> _
     ReadOnly Property STARTING_TARIFF() As Byte
-    <DispId(72)> _
+    <DispId(73)> _
     ReadOnly Property INITIAL_FEE() As Int32
 End Interface

@@ -9,8 +9,8 @@ Friend Module fileModule
 
 
     Friend Function saveFile(ByVal path As String, ByVal data As String, ByVal append As Boolean) As Byte
+        Dim sw As StreamWriter = Nothing
         Try
-            Dim sw As StreamWriter
             If File.Exists(path) Then
                 File.SetAttributes(path, FileAttributes.Normal)
                 sw = New StreamWriter(path, append, Encoding.UTF8)
@@ -23,18 +23,23 @@ Friend Module fileModule
             sw.Dispose()
         Catch ex As Exception
             Return cEXCEPTION_ERROR
+        Finally
+            If sw IsNot Nothing Then sw.Close()
         End Try
         Return cOK
     End Function
 
     Friend Function loadFile(ByVal path As String) As String
+        Dim sr As StreamReader = Nothing
         Try
-            Dim sr As New StreamReader(path, Encoding.UTF8)
+            sr = New StreamReader(path, Encoding.UTF8)
             loadFile = sr.ReadToEnd
             sr.Close()
             sr.Dispose()
         Catch ex As Exception
             Return ""
+        Finally
+            If sr IsNot Nothing Then sr.Close()
         End Try
     End Function
 

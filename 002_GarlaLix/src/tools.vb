@@ -262,9 +262,9 @@ Friend Module tools
             CRC = CRC Xor data(i)
             For j As Integer = 1 To 8
                 If (CRC And 1) <> 0 Then
-                    CRC = CRC >> 2 Xor &H8408
+                    CRC = CRC >> 1 Xor &H8408
                 Else
-                    CRC >>= 2
+                    CRC >>= 1
                 End If
             Next
         Next
@@ -323,22 +323,23 @@ Friend Module tools
         For i As Integer = 0 To n - 1
             v(i) = CUInt(dataToEncrypt(i * 4 + 3) + dataToEncrypt(i * 4 + 2) * 256UL + dataToEncrypt(i * 4 + 1) * 65536UL + dataToEncrypt(i * 4) * 16777216UL)
         Next
-        Dim sum As Integer = 0
-        Dim y As Integer = 0
+        'the words, sum and MX wrap around at 32 bits, as the cipher needs
+        Dim sum As UInt32 = 0
+        Dim y As UInt32 = 0
         Dim e As UInt32 = 0
-        Dim z As Integer = CInt(v(n - 1))
+        Dim z As UInt32 = v(n - 1)
         Dim q As Integer = 6 + 52 \ n
         Do
-            sum += DELTA
+            sum = CUInt((sum + DELTA) And &HFFFFFFFFL)
             e = CUInt((sum >> 2) And 3)
             For i As Integer = 0 To n - 2
-                y = CInt(v(i + 1))
-                v(i) = CUInt(v(i) + MX(z, y, sum, cipherKey, CUInt(i), e))
-                z = CInt(v(i))
+                y = v(i + 1)
+                v(i) = CUInt((v(i) + CLng(MX(z, y, sum, cipherKey, CUInt(i), e))) And &HFFFFFFFFL)
+                z = v(i)
             Next
-            y = CInt(v(0))
-            v(n - 1) = CUInt(v(n - 1) + MX(z, y, sum, cipherKey, CUInt(n - 1), e))
-            z = CInt(v(n - 1))
+            y = v(0)
+            v(n - 1) = CUInt((v(n - 1) + CLng(MX(z, y, sum, cipherKey, CUInt(n - 1), e))) And &HFFFFFFFFL)
+            z = v(n - 1)
             q -= 1
         Loop While q > 0
 
@@ -365,21 +366,22 @@ Friend Module tools
             v(i) = CUInt(dataToDecrypt(i * 4 + 3) + dataToDecrypt(i * 4 + 2) * 256UL + dataToDecrypt(i * 4 + 1) * 65536UL + dataToDecrypt(i * 4) * 16777216UL)
         Next
         Dim q As Integer = 6 + 52 \ n
-        Dim sum As Integer = q * DELTA
-        Dim y As Integer = CInt(v(0))
+        'the words, sum and MX wrap around at 32 bits, as the cipher needs
+        Dim sum As UInt32 = CUInt((q * CLng(DELTA)) And &HFFFFFFFFL)
+        Dim y As UInt32 = v(0)
         Dim e As UInt32 = 0
-        Dim z As Integer = 0
+        Dim z As UInt32 = 0
         Do
             e = CUInt((sum >> 2) And 3)
             For i As Integer = n - 1 To 1 Step -1
-                z = CInt(v(i - 1))
-                v(i) = CUInt(v(i) - MX(z, y, sum, cipherKey, CUInt(i), e))
-                y = CInt(v(i))
+                z = v(i - 1)
+                v(i) = CUInt((v(i) - CLng(MX(z, y, sum, cipherKey, CUInt(i), e))) And &HFFFFFFFFL)
+                y = v(i)
             Next
-            z = CInt(v(n - 1))
-            v(0) = CUInt(v(0) - MX(z, y, sum, cipherKey, 0, e))
-            y = CInt(v(0))
-            sum -= DELTA
+            z = v(n - 1)
+            v(0) = CUInt((v(0) - CLng(MX(z, y, sum, cipherKey, 0, e))) And &HFFFFFFFFL)
+            y = v(0)
+            sum = CUInt((sum - DELTA) And &HFFFFFFFFL)
 
         Loop While sum <> 0
 
@@ -390,8 +392,8 @@ Friend Module tools
     End Function
 
 
-    Private Function MX(ByVal z As Integer, ByVal y As Integer, ByVal sum As Integer, ByVal cipherKey() As UInt32, ByVal p As UInt32, ByVal e As UInt32) As Integer
-        Return CInt((((z >> 5) Xor (y << 2)) + ((y >> 3) Xor (z << 4))) Xor ((sum Xor y) + (CLng(cipherKey((CInt(p) And 3) Xor CInt(e))) Xor z)))
+    Private Function MX(ByVal z As UInt32, ByVal y As UInt32, ByVal sum As UInt32, ByVal cipherKey() As UInt32, ByVal p As UInt32, ByVal e As UInt32) As UInt32
+        Return CUInt(((CLng((z >> 5) Xor (y << 2)) + ((y >> 3) Xor (z << 4))) Xor ((sum Xor y) + CLng(cipherKey((CInt(p) And 3) Xor CInt(e)) Xor z))) And &HFFFFFFFFL)
     End Function
 
 #End Region

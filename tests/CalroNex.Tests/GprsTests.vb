@@ -92,6 +92,18 @@ Public Class GprsTests
         Next
     End Sub
 
+    ' A downloaded line too short to hold a command, as downloadDataFromServer leaves it in p_data.
+    <Fact>
+    Public Sub ALineTooShortForARecordGives255AndReadingGoesOn()
+        Dim gprs As New GarlaLix.ComGPRS()
+        gprs.setTaxiIdentifiers("3021001")
+        GetType(GarlaLix.ComGPRS).GetField("p_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(gprs,
+            New String() {"timestamp;serialNumber;command;sequence;startTime;endTime;", "2026-12-20 10:00:00;3021001", ""})
+        gprs.rewind()
+        Assert.Equal(255, CInt(gprs.readNext()))
+        Assert.Equal(100, CInt(gprs.readNext()))
+    End Sub
+
     <Fact>
     Public Sub WrongCredentialsOrAnUnknownTaxiGive101()
         Dim gprs As New GarlaLix.ComGPRS()

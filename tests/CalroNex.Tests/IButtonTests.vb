@@ -116,6 +116,50 @@ Public Class IButtonTests
         Assert.DoesNotContain("Pages Skipped", text)
     End Sub
 
+    ' A hex block with its checksum byte appended: the low byte of the sum of its bytes.
+    Private Function Block(hex As String) As String
+        Dim sum As Integer = 0
+        For i As Integer = 0 To hex.Length - 2 Step 2
+            sum += Convert.ToInt32(hex.Substring(i, 2), 16)
+        Next
+        Return hex & (sum And 255).ToString("X2")
+    End Function
+
+    <Fact>
+    Public Sub ExtraBlocksAndACreditTripBecomeText()
+        Dim data As String = CalroNex.fileModule.readFromBinFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "keydata.bin"))
+        ' Firmware bits 38 (152) in the start record; the trip paid by a credit card.
+        Dim start As String = Block(data.Substring(0, 140) & "98")
+        Dim trip As String = Block(data.Substring(144, 30) & "B050")
+        ' Extra start block: sealing date 15.03.2024 (BCD). Credit card: 19-byte number, 12/25.
+        Dim extraStart As String = Block(("64" & "".PadLeft(24, "0"c) & "240315").PadRight(268, "0"c))
+        Dim credit As String = Block("43" & "01" & "0007" & "34313131313131313131313131313131000000" & "0C19" & "00")
+        ' Extra trip block: tariff 1 "A" with time value 100 and distance value 250.
+        Dim extraTrip As String = Block(("68" & "41" & "0064" & "00FA").PadRight(178, "0"c))
+        ' Extra end block: program date 30.11.2023 (BCD), VAT 1 of 19 % with 500 cash and 3000 credit.
+        Dim extraEnd As String = Block("6E" & "".PadLeft(24, "0"c) & "231130" & "00" & "0013".PadRight(24, "0"c) & "000001F4".PadRight(48, "0"c) & "00000BB8".PadRight(48, "0"c) & "000000")
+
+        Dim text As String = form.ib.BinToText(start & extraStart & trip & credit & extraTrip & data.Substring(180) & extraEnd)
+        Assert.DoesNotContain("Unknown", text)
+        Assert.DoesNotContain("Pages Skipped", text)
+        Assert.Contains("FORMAT_VERSION: ".PadRight(18) & "1.52", text)
+        Assert.Contains(#3/15/2024#.ToString("dd/MM/yyyy"), text)
+        Assert.Contains("CREDIT_CARD_NUMBER: ".PadRight(28) & "4111111111111111", text)
+        Assert.Contains("TARIFF 1" & " TIME VALUE: ".PadRight(36) & (1.0).ToString("0.00"), text)
+        Assert.Contains(#11/30/2023#.ToString("dd/MM/yyyy"), text)
+        Assert.Contains("VAT_CASH 1 : ".PadRight(20) & (5.0).ToString("0.00"), text)
+        Assert.Contains("VAT_CREDIT 1 : ".PadRight(20) & (30.0).ToString("0.00"), text)
+    End Sub
+
+    <Fact>
+    Public Sub ClearToNextAddressErasesTheUsedArea()
+        Connect()
+        Run(3, DataKey)
+        Assert.Equal(0, CInt(form.ib.ClearToNextAddress()))
+        Assert.Equal(0, form.ib.readAllData())
+        Assert.DoesNotContain("STX100042", Text.Encoding.ASCII.GetString(System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey))))
+    End Sub
+
     <Fact>
     Public Sub BinaryDataThatEndsInsideATelegramStops()
         Dim image As String = BitConverter.ToString(System.IO.File.ReadAllBytes(Path.Combine(keys, DataKey))).Replace("-", "")

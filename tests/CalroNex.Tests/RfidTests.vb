@@ -140,6 +140,39 @@ Public Class RfidTests
         Assert.False(form.rfid.ValidateGoBD(changed, "English"))
     End Sub
 
+    ' Where the card file's header of the shift data begins: its size stands at 25, the next write
+    ' address at 27 and the checksum of the 62 bytes before it at 62, each two bytes high first.
+    Private Function Header(card() As Byte) As Integer
+        Return Text.Encoding.ASCII.GetString(card).IndexOf("SEM")
+    End Function
+
+    <Fact>
+    Public Sub EraseOnA4kBCardWritesTheSizeOfA4kBCard()
+        Dim file As String = Path.Combine(folder, "MasterRD.card")
+        Dim card() As Byte = System.IO.File.ReadAllBytes(file)
+        card(7) = &H18
+        System.IO.File.WriteAllBytes(file, card)
+        Assert.Equal(0, form.RFID_Card_Erase())
+        card = System.IO.File.ReadAllBytes(file)
+        Dim h As Integer = Header(card)
+        Assert.Equal(3582, card(h + 25) * 256 + card(h + 26) + card(h + 27) * 256 + card(h + 28))
+    End Sub
+
+    <Fact>
+    Public Sub TheCardAsTextStopsWhereTheLastRecordIsCutShort()
+        Dim file As String = Path.Combine(folder, "MasterRD.card")
+        Dim card() As Byte = System.IO.File.ReadAllBytes(file)
+        Dim h As Integer = Header(card)
+        card(h + 28) = CByte(card(h + 28) + 4)
+        card(h + 63) = CByte(card(h + 63) + 4)
+        System.IO.File.WriteAllBytes(file, card)
+        form.rfid.RFID_Card_Info()
+        Dim text As String = Nothing
+        Assert.True(Threading.Tasks.Task.Run(Sub() text = form.rfid.ExportCardDataToString()).Wait(20000))
+        Assert.Contains("Shift End", text)
+        Assert.Contains("Unknown: 255", text)
+    End Sub
+
     <Fact>
     Public Sub TheCardAsTextGivesItsParametersAndRecords()
         form.rfid.RFID_Card_Info()
