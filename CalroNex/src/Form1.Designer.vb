@@ -87,14 +87,14 @@ Partial Class Form1
         Me.RFID_DriverRadioButton = New System.Windows.Forms.RadioButton()
         Me.RFID_OwnerRadioButton = New System.Windows.Forms.RadioButton()
         Me.RFID_FormatButton = New System.Windows.Forms.Button()
-        Me.RFID_DriverIdTextBox2 = New System.Windows.Forms.TextBox()
+        Me.RFID_DriverIdTextBox = New System.Windows.Forms.TextBox()
         Me.RFID_DriverNameTextBox = New System.Windows.Forms.TextBox()
-        Me.RFID_OwnerIdTextBox2 = New System.Windows.Forms.TextBox()
-        Me.RFID_CompanyNameTextBox2 = New System.Windows.Forms.TextBox()
+        Me.RFID_OwnerIdTextBox = New System.Windows.Forms.TextBox()
+        Me.RFID_CompanyNameTextBox = New System.Windows.Forms.TextBox()
         Me.RFID_DriverNameLabel = New System.Windows.Forms.Label()
-        Me.RFID_OwnerIdTextBox = New System.Windows.Forms.Label()
-        Me.RFID_DriverIdTextBox = New System.Windows.Forms.Label()
-        Me.RFID_CompanyNameTextBox = New System.Windows.Forms.Label()
+        Me.RFID_OwnerIdLabel = New System.Windows.Forms.Label()
+        Me.RFID_DriverIdLabel = New System.Windows.Forms.Label()
+        Me.RFID_CompanyNameLabel = New System.Windows.Forms.Label()
         Me.gprsTabPage = New System.Windows.Forms.TabPage()
         Me.createTxtCheckBox = New System.Windows.Forms.CheckBox()
         Me.downloadButton = New System.Windows.Forms.Button()
@@ -756,14 +756,14 @@ Partial Class Form1
         Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverRadioButton)
         Me.RFID_GroupBox2.Controls.Add(Me.RFID_OwnerRadioButton)
         Me.RFID_GroupBox2.Controls.Add(Me.RFID_FormatButton)
-        Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverIdTextBox2)
-        Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverNameTextBox)
-        Me.RFID_GroupBox2.Controls.Add(Me.RFID_OwnerIdTextBox2)
-        Me.RFID_GroupBox2.Controls.Add(Me.RFID_CompanyNameTextBox2)
-        Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverNameLabel)
-        Me.RFID_GroupBox2.Controls.Add(Me.RFID_OwnerIdTextBox)
         Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverIdTextBox)
+        Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverNameTextBox)
+        Me.RFID_GroupBox2.Controls.Add(Me.RFID_OwnerIdTextBox)
         Me.RFID_GroupBox2.Controls.Add(Me.RFID_CompanyNameTextBox)
+        Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverNameLabel)
+        Me.RFID_GroupBox2.Controls.Add(Me.RFID_OwnerIdLabel)
+        Me.RFID_GroupBox2.Controls.Add(Me.RFID_DriverIdLabel)
+        Me.RFID_GroupBox2.Controls.Add(Me.RFID_CompanyNameLabel)
         Me.RFID_GroupBox2.Enabled = False
         Me.RFID_GroupBox2.Location = New System.Drawing.Point(8, 111)
         Me.RFID_GroupBox2.Name = "RFID_GroupBox2"
@@ -985,13 +985,13 @@ Partial Class Form1
         Me.RFID_FormatButton.Text = "Format"
         Me.RFID_FormatButton.UseVisualStyleBackColor = True
         '
-        'RFID_DriverIdTextBox2
+        'RFID_DriverIdTextBox
         '
-        Me.RFID_DriverIdTextBox2.Location = New System.Drawing.Point(180, 94)
-        Me.RFID_DriverIdTextBox2.MaxLength = 6
-        Me.RFID_DriverIdTextBox2.Name = "RFID_DriverIdTextBox2"
-        Me.RFID_DriverIdTextBox2.Size = New System.Drawing.Size(105, 20)
-        Me.RFID_DriverIdTextBox2.TabIndex = 8
+        Me.RFID_DriverIdTextBox.Location = New System.Drawing.Point(180, 94)
+        Me.RFID_DriverIdTextBox.MaxLength = 6
+        Me.RFID_DriverIdTextBox.Name = "RFID_DriverIdTextBox"
+        Me.RFID_DriverIdTextBox.Size = New System.Drawing.Size(105, 20)
+        Me.RFID_DriverIdTextBox.TabIndex = 8
         '
         'RFID_DriverNameTextBox
         '
@@ -1004,21 +1004,21 @@ Partial Class Form1
         Me.RFID_DriverNameTextBox.Size = New System.Drawing.Size(229, 48)
         Me.RFID_DriverNameTextBox.TabIndex = 7
         '
-        'RFID_OwnerIdTextBox2
+        'RFID_OwnerIdTextBox
         '
-        Me.RFID_OwnerIdTextBox2.Location = New System.Drawing.Point(180, 68)
-        Me.RFID_OwnerIdTextBox2.MaxLength = 6
-        Me.RFID_OwnerIdTextBox2.Name = "RFID_OwnerIdTextBox2"
-        Me.RFID_OwnerIdTextBox2.Size = New System.Drawing.Size(105, 20)
-        Me.RFID_OwnerIdTextBox2.TabIndex = 6
+        Me.RFID_OwnerIdTextBox.Location = New System.Drawing.Point(180, 68)
+        Me.RFID_OwnerIdTextBox.MaxLength = 6
+        Me.RFID_OwnerIdTextBox.Name = "RFID_OwnerIdTextBox"
+        Me.RFID_OwnerIdTextBox.Size = New System.Drawing.Size(105, 20)
+        Me.RFID_OwnerIdTextBox.TabIndex = 6
         '
-        'RFID_CompanyNameTextBox2
+        'RFID_CompanyNameTextBox
         '
-        Me.RFID_CompanyNameTextBox2.Location = New System.Drawing.Point(180, 42)
-        Me.RFID_CompanyNameTextBox2.MaxLength = 10
-        Me.RFID_CompanyNameTextBox2.Name = "RFID_CompanyNameTextBox2"
-        Me.RFID_CompanyNameTextBox2.Size = New System.Drawing.Size(105, 20)
-        Me.RFID_CompanyNameTextBox2.TabIndex = 5
+        Me.RFID_CompanyNameTextBox.Location = New System.Drawing.Point(180, 42)
+        Me.RFID_CompanyNameTextBox.MaxLength = 10
+        Me.RFID_CompanyNameTextBox.Name = "RFID_CompanyNameTextBox"
+        Me.RFID_CompanyNameTextBox.Size = New System.Drawing.Size(105, 20)
+        Me.RFID_CompanyNameTextBox.TabIndex = 5
         '
         'RFID_DriverNameLabel
         '
@@ -1029,32 +1029,32 @@ Partial Class Form1
         Me.RFID_DriverNameLabel.TabIndex = 0
         Me.RFID_DriverNameLabel.Text = "Driver Name:"
         '
-        'RFID_OwnerIdTextBox
+        'RFID_OwnerIdLabel
         '
-        Me.RFID_OwnerIdTextBox.AutoSize = True
-        Me.RFID_OwnerIdTextBox.Location = New System.Drawing.Point(15, 69)
-        Me.RFID_OwnerIdTextBox.Name = "RFID_OwnerIdTextBox"
-        Me.RFID_OwnerIdTextBox.Size = New System.Drawing.Size(133, 13)
-        Me.RFID_OwnerIdTextBox.TabIndex = 0
-        Me.RFID_OwnerIdTextBox.Text = "Company ID (owner code):"
+        Me.RFID_OwnerIdLabel.AutoSize = True
+        Me.RFID_OwnerIdLabel.Location = New System.Drawing.Point(15, 69)
+        Me.RFID_OwnerIdLabel.Name = "RFID_OwnerIdLabel"
+        Me.RFID_OwnerIdLabel.Size = New System.Drawing.Size(133, 13)
+        Me.RFID_OwnerIdLabel.TabIndex = 0
+        Me.RFID_OwnerIdLabel.Text = "Company ID (owner code):"
         '
-        'RFID_DriverIdTextBox
+        'RFID_DriverIdLabel
         '
-        Me.RFID_DriverIdTextBox.AutoSize = True
-        Me.RFID_DriverIdTextBox.Location = New System.Drawing.Point(15, 97)
-        Me.RFID_DriverIdTextBox.Name = "RFID_DriverIdTextBox"
-        Me.RFID_DriverIdTextBox.Size = New System.Drawing.Size(52, 13)
-        Me.RFID_DriverIdTextBox.TabIndex = 0
-        Me.RFID_DriverIdTextBox.Text = "Driver ID:"
+        Me.RFID_DriverIdLabel.AutoSize = True
+        Me.RFID_DriverIdLabel.Location = New System.Drawing.Point(15, 97)
+        Me.RFID_DriverIdLabel.Name = "RFID_DriverIdLabel"
+        Me.RFID_DriverIdLabel.Size = New System.Drawing.Size(52, 13)
+        Me.RFID_DriverIdLabel.TabIndex = 0
+        Me.RFID_DriverIdLabel.Text = "Driver ID:"
         '
-        'RFID_CompanyNameTextBox
+        'RFID_CompanyNameLabel
         '
-        Me.RFID_CompanyNameTextBox.AutoSize = True
-        Me.RFID_CompanyNameTextBox.Location = New System.Drawing.Point(15, 45)
-        Me.RFID_CompanyNameTextBox.Name = "RFID_CompanyNameTextBox"
-        Me.RFID_CompanyNameTextBox.Size = New System.Drawing.Size(85, 13)
-        Me.RFID_CompanyNameTextBox.TabIndex = 0
-        Me.RFID_CompanyNameTextBox.Text = "Company Name:"
+        Me.RFID_CompanyNameLabel.AutoSize = True
+        Me.RFID_CompanyNameLabel.Location = New System.Drawing.Point(15, 45)
+        Me.RFID_CompanyNameLabel.Name = "RFID_CompanyNameLabel"
+        Me.RFID_CompanyNameLabel.Size = New System.Drawing.Size(85, 13)
+        Me.RFID_CompanyNameLabel.TabIndex = 0
+        Me.RFID_CompanyNameLabel.Text = "Company Name:"
         '
         'gprsTabPage
         '

@@ -124,11 +124,11 @@ Partial Public Class Form1
     ''' Returning True from TrapKey sets Handled, which drops the key so only digits and backspace
     ''' reach the box.
     ''' </summary>
-    Private Sub tpidnoTextBox_TextChanged(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles tpidnoTextBox.KeyPress
+    Private Sub tpidnoTextBox_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles tpidnoTextBox.KeyPress
         e.Handled = TrapKey(CStr(Asc(e.KeyChar)))
     End Sub
 
-    Private Sub serialNumberTextBox_TextChanged(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles serialNumberTextBox.KeyPress
+    Private Sub serialNumberTextBox_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles serialNumberTextBox.KeyPress
         e.Handled = TrapKey(CStr(Asc(e.KeyChar)))
     End Sub
 
@@ -389,7 +389,7 @@ Partial Public Class Form1
         End If
     End Function
 
-    Private Sub driverIdTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles driverIdTextBox.KeyPress, RFID_DriverIdTextBox2.KeyPress
+    Private Sub driverIdTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles driverIdTextBox.KeyPress, RFID_DriverIdTextBox.KeyPress
         e.Handled = DriverTrapKey(CStr(Asc(e.KeyChar)))
     End Sub
 
@@ -487,9 +487,9 @@ Partial Public Class Form1
         RFID_DeviceNameLabel.Text = texts(86 + value)
         RFID_DeviceVersionLabel.Text = texts(88 + value)
         RFID_Card_SerialLabel.Text = texts(90 + value)
-        RFID_CompanyNameTextBox.Text = texts(12 + value)
-        RFID_OwnerIdTextBox.Text = texts(14 + value)
-        RFID_DriverIdTextBox.Text = texts(16 + value)
+        RFID_CompanyNameLabel.Text = texts(12 + value)
+        RFID_OwnerIdLabel.Text = texts(14 + value)
+        RFID_DriverIdLabel.Text = texts(16 + value)
         RFID_ExtraInfoLabel.Text = texts(18 + value)
         RFID_DriverNameLabel.Text = texts(20 + value)
         RFID_KeyTypeLabel.Text = texts(22 + value)
@@ -564,9 +564,9 @@ Partial Public Class Form1
             RFID_Card_SerialLabel2.ForeColor = Color.Red
             RFID_Card_SerialLabel2.Text = rfid.Card_Model
 
-            RFID_CompanyNameTextBox2.Text = ""
-            RFID_OwnerIdTextBox2.Text = ""
-            RFID_DriverIdTextBox2.Text = ""
+            RFID_CompanyNameTextBox.Text = ""
+            RFID_OwnerIdTextBox.Text = ""
+            RFID_DriverIdTextBox.Text = ""
             RFID_DriverNameTextBox.Text = ""
             RFID_ExtraInfoCheckBox.Checked = False
             RFID_OwnerRadioButton.Checked = False
@@ -583,9 +583,9 @@ Partial Public Class Form1
             ' card found
             RFID_Card_SerialLabel2.ForeColor = Color.Black
             RFID_Card_SerialLabel2.Text = rfid.Card_Serial & " - " & rfid.Card_Size
-            RFID_CompanyNameTextBox2.Text = rfid.COMPANY
-            RFID_OwnerIdTextBox2.Text = rfid.COMPANY_ID
-            RFID_DriverIdTextBox2.Text = rfid.DRIVER_ID
+            RFID_CompanyNameTextBox.Text = rfid.COMPANY
+            RFID_OwnerIdTextBox.Text = rfid.COMPANY_ID
+            RFID_DriverIdTextBox.Text = rfid.DRIVER_ID
             RFID_DriverNameTextBox.Text = rfid.FULL_NAME
             RFID_ExtraInfoCheckBox.Checked = False
             If rfid.FULL_NAME.Length > 0 Then
@@ -628,7 +628,7 @@ Partial Public Class Form1
         RFID_Card_SerialLabel2.Text = rfid.Card_Serial & " - " & rfid.Card_Size
 
 
-        Dim result As UInt16 = rfid.RFID_Card_Format(RFID_OwnerIdTextBox2.Text.ToUpper(), RFID_CompanyNameTextBox2.Text, RFID_DriverIdTextBox2.Text, _
+        Dim result As UInt16 = rfid.RFID_Card_Format(RFID_OwnerIdTextBox.Text.ToUpper(), RFID_CompanyNameTextBox.Text, RFID_DriverIdTextBox.Text, _
             ConfigurationFlags(RFID_CanClosePreviousCheckBox.Checked, RFID_OwnerRadioButton.Checked, RFID_CollectDataCheckBox.Checked, _
                                RFID_ExtraInfoCheckBox.Checked, RFID_IgnoreOwnerCodeCheckBox.Checked, RFID_AutoEraseCheckBox.Checked), _
             driver_full_name)
@@ -772,7 +772,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Reads the key that the user chooses. A click on the box itself comes before the choice.
     ''' </summary>
-    Private Sub ibuttonComboBox_Click(sender As Object, e As EventArgs) Handles ibuttonComboBox.SelectionChangeCommitted
+    Private Sub ibuttonComboBox_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles ibuttonComboBox.SelectionChangeCommitted
         runiButtonOperation(3)
     End Sub
 
@@ -840,7 +840,7 @@ Partial Public Class Form1
         driverNameTextBox.Enabled = addExtraInfoCheckBox.Checked
     End Sub
 
-    Private Sub companyIdTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles companyIdTextBox.KeyPress, RFID_OwnerIdTextBox2.KeyPress
+    Private Sub companyIdTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles companyIdTextBox.KeyPress, RFID_OwnerIdTextBox.KeyPress
         e.Handled = TrapKeyHEX(CStr(Asc(e.KeyChar)))
     End Sub
 

@@ -38,14 +38,14 @@ Partial Class Form1
     Friend WithEvents RFID_DriverRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents RFID_OwnerRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents RFID_FormatButton As System.Windows.Forms.Button
-    Friend WithEvents RFID_DriverIdTextBox2 As System.Windows.Forms.TextBox
+    Friend WithEvents RFID_DriverIdTextBox As System.Windows.Forms.TextBox
     Friend WithEvents RFID_DriverNameTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents RFID_OwnerIdTextBox2 As System.Windows.Forms.TextBox
-    Friend WithEvents RFID_CompanyNameTextBox2 As System.Windows.Forms.TextBox
+    Friend WithEvents RFID_OwnerIdTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents RFID_CompanyNameTextBox As System.Windows.Forms.TextBox
     Friend WithEvents RFID_DriverNameLabel As System.Windows.Forms.Label
-    Friend WithEvents RFID_OwnerIdTextBox As System.Windows.Forms.Label
-    Friend WithEvents RFID_DriverIdTextBox As System.Windows.Forms.Label
-    Friend WithEvents RFID_CompanyNameTextBox As System.Windows.Forms.Label
+    Friend WithEvents RFID_OwnerIdLabel As System.Windows.Forms.Label
+    Friend WithEvents RFID_DriverIdLabel As System.Windows.Forms.Label
+    Friend WithEvents RFID_CompanyNameLabel As System.Windows.Forms.Label
     Friend WithEvents RFID_DeviceVersionLabel As System.Windows.Forms.Label
     Friend WithEvents RFID_DeviceVersionLabel2 As System.Windows.Forms.Label
     Friend WithEvents RFID_DeviceNameLabel2 As System.Windows.Forms.Label
