@@ -65,7 +65,7 @@ Public Class ComGPRS
         p_username = username
         p_password = password
         p_connectionSettingsAdded = True
-        Return 0
+        Return cOK
     End Function
 
     Public Function setTaxiIdentifiers(ByVal serialNumber As String) As Byte Implements _ComGPRS.setTaxiIdentifiers
@@ -73,14 +73,14 @@ Public Class ComGPRS
         p_tpId = ""
         p_tpIdNo = ""
         p_serial_or_tpId = True
-        Return 0
+        Return cOK
     End Function
     Public Function setTaxiIdentifiers(ByVal tpId As String, ByVal tpIdNo As String) As Byte Implements _ComGPRS.setTaxiIdentifiers
         p_tpId = tpId.ToUpper
         p_tpIdNo = tpIdNo
         p_serialNumber = ""
         p_serial_or_tpId = False
-        Return 0
+        Return cOK
     End Function
 
     Public Function downloadDataFromServer(ByVal startDate As String, ByVal endDate As String) As Byte Implements _ComGPRS.downloadDataFromServer
@@ -127,12 +127,12 @@ Public Class ComGPRS
             If Not p_data(0).Contains("timestamp;serialNumber;command;sequence;startTime;endTime;") And _
                 Not p_data(0).Contains("timestamp;tpId;tpIdNo;command;sequence;startTime;endTime;") Then
                 p_data = New String() {}
-                Return 101 'wrong username/pwd combo or wrong serial number
+                Return cDOWNLOAD_ERROR 'wrong username/pwd combo or wrong serial number
             End If
         Catch ex As System.Net.WebException
-            Return 255 'something got wrong with the download
+            Return cEXCEPTION_ERROR 'something got wrong with the download
         End Try
-        Return 0
+        Return cOK
     End Function
 
     Private Shared Function EncodeQueryValue(ByVal value As String) As String
@@ -144,7 +144,7 @@ Public Class ComGPRS
         Dim record As Object = New Object
         Try
             If p_currentIndex > p_data.Length - 1 OrElse p_data(p_currentIndex) = "" Then
-                Return CByte(100)
+                Return cEND_OF_DATA
             End If
             Dim pieces() As String
             pieces = p_data(p_currentIndex).Split(CChar(";"))
@@ -163,8 +163,7 @@ Public Class ComGPRS
                 Case "shifts"
                     record = New ComShift(pieces)
                     If record.DATA_TYPE = "Shift Start" Then
-                        pCurrentShift = New ComShift
-                        pCurrentShift = CType(record, ComShift)
+                        pCurrentShift = record
                     Else
                         record.addShiftStartData(pCurrentShift)
                     End If
@@ -191,7 +190,7 @@ Public Class ComGPRS
             'record is still a plain Object when the line could not be made into a record
             If TypeOf record Is ComShift OrElse TypeOf record Is ComTrip Then record.setValid(False)
             p_currentIndex += 1
-            Return CByte(255)
+            Return cEXCEPTION_ERROR
         End Try
         p_currentIndex += 1
         Return record

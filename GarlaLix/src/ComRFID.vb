@@ -1688,7 +1688,7 @@ Public Class ComRFID
                 p_IsValid = True
             Else
                 p_IsValid = False
-                Return 10
+                Return cUNKNOWN_KEY_ERROR
             End If
 
 
@@ -1696,7 +1696,7 @@ Public Class ComRFID
             Dim checksum2 As UInt16 = ConvertHexToUShort(pMilavioInfo.Substring(pMilavioInfo.Length - 4, 4))
             If checksum <> checksum2 Then
                 p_IsValid = False
-                Return 6
+                Return cCHECKSUM_ERROR
             End If
 
             pCompany = convertHexToString(pMilavioInfo.Substring(pos, 10 * 2 + 2))
@@ -1769,13 +1769,13 @@ Public Class ComRFID
                                                                 drv})).PadLeft(8, "0")
             If tempCRC <> pEncrypted Then
                 p_IsValid = False
-                Return 5
+                Return cCRC_ERROR
             End If
 
         Catch ex As Exception
-            Return &HFF
+            Return cEXCEPTION_ERROR
         End Try
-        Return 0
+        Return cOK
 
     End Function
     Public Function RFID_Card_Shift_Data() As Integer Implements _ComRFID.RFID_Card_Shift_Data
@@ -1814,9 +1814,7 @@ Public Class ComRFID
                     Dim temp As New ComShift(result)
                     If temp.isValid Then
                         pPosition += 126
-                        str = New ComShift
                         str = temp
-                        pCurrentShift = New ComShift
                         pCurrentShift = temp
                     Else
                         p_SkippedPages = True
@@ -1828,7 +1826,6 @@ Public Class ComRFID
                     If temp.isValid Then
                         pPosition += 126
                         temp.addShiftStartData(pCurrentShift)
-                        str = New ComShift
                         str = temp
                     Else
                         p_SkippedPages = True
@@ -1863,7 +1860,6 @@ Public Class ComRFID
                         End If
 
                         If temp.isValid Then
-                            str = New ComTrip
                             str = temp
                         Else
                             p_SkippedPages = True
@@ -1889,7 +1885,6 @@ Public Class ComRFID
 
                         Catch ex As Exception
                         End Try
-                        str = New ComTrip
                         str = temp
                     Else
                         p_SkippedPages = True

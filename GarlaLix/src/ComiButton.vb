@@ -279,7 +279,7 @@ Public Class ComiButton
         Dim data() As SByte
 
         If p_Id = "" Then    'iButton ID not known
-            Return 1
+            Return cID_ERROR
         Else
             'iButton ID known
             Try
@@ -316,7 +316,7 @@ Public Class ComiButton
                 End While
             Catch ex As Exception
                 'an error occured while reading the data
-                Return 255
+                Return cEXCEPTION_ERROR
             End Try
         End If
 
@@ -339,7 +339,7 @@ Public Class ComiButton
         Dim data() As SByte
 
         If p_Id = "" Then    'iButton ID not known
-            Return 1
+            Return cID_ERROR
         Else
             'iButton ID known
             Try
@@ -378,10 +378,10 @@ Public Class ComiButton
                 End While
             Catch ex As Exception
                 'an error occured while clearing the data
-                Return 4
+                Return cCLEAR_ERROR
             End Try
         End If
-        Return 0
+        Return cOK
     End Function
 
     'WRITE DATA
@@ -391,7 +391,7 @@ Public Class ComiButton
 
     Protected Friend Function write(ByVal start As Integer, ByVal data() As SByte) As Byte
         If p_Id = "" Then    'iButton ID not known
-            Return 1
+            Return cID_ERROR
         Else
             'iButton ID known
             Try
@@ -431,11 +431,11 @@ Public Class ComiButton
                 End While
             Catch ex As Exception
                 'an error occured while writing the data
-                Return 3
+                Return cWRITE_ERROR
             End Try
         End If
 
-        Return 0
+        Return cOK
     End Function
 
     Friend Function write(ByVal start As Integer, ByVal data As String) As Byte
@@ -493,7 +493,7 @@ Public Class ComiButton
 
     Public Function ClearAllData() As Byte Implements _ComiButton.ClearAllData
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
 
         Dim RetVal As Byte = 0
@@ -506,7 +506,7 @@ Public Class ComiButton
                 RetVal = clear(p_FirstDataAddress, pSize)
                 If RetVal = 0 Then Exit For
             Next
-            If RetVal <> 0 Then Return 4
+            If RetVal <> 0 Then Return cCLEAR_ERROR
 
             If RetVal = 0 Then
 
@@ -532,7 +532,7 @@ Public Class ComiButton
             End If
         Catch ex As Exception
             'an error occured while clearing the key
-            RetVal = 255
+            RetVal = cEXCEPTION_ERROR
         End Try
 
         Return RetVal
@@ -541,7 +541,7 @@ Public Class ComiButton
     'Reset NextWriteAddress to Memory Beginning...
     Public Function ClearToNextAddress() As Byte Implements _ComiButton.ClearToNextAddress
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
 
         Dim RetVal As Byte = 0
@@ -577,7 +577,7 @@ Public Class ComiButton
                 End If
 
             Next
-            If RetVal <> 0 Then Return 4
+            If RetVal <> 0 Then Return cCLEAR_ERROR
 
             If RetVal = 0 Then
 
@@ -585,12 +585,12 @@ Public Class ComiButton
                     RetVal = clear(p_FirstDataAddress, usedEnd - p_FirstDataAddress)
                     If RetVal = 0 Then Exit For
                 Next
-                If RetVal <> 0 Then Return 4
+                If RetVal <> 0 Then Return cCLEAR_ERROR
             End If
 
         Catch ex As Exception
             'an error occured while clearing the key
-            RetVal = 255
+            RetVal = cEXCEPTION_ERROR
         End Try
 
         Return RetVal
@@ -599,7 +599,7 @@ Public Class ComiButton
     'If there is no card entered the empty form will be taken to overwrite a given Key...
     Public Function FormatKey() As Byte Implements _ComiButton.FormatKey
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
 
         Return FormatKey("", "", "", 0, "")
@@ -623,7 +623,7 @@ Public Class ComiButton
 
         'Check if adapter is open and iButton selected
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
         '*** FormatKey ***
 
@@ -764,7 +764,7 @@ Public Class ComiButton
     Public Function ReadParameters() As Byte Implements _ComiButton.ReadParameters
         'Check Adapter Connection
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
 
         Try
@@ -796,13 +796,13 @@ Public Class ComiButton
                 p_IsValid = True
             Else
                 p_IsValid = False
-                Return 10
+                Return cUNKNOWN_KEY_ERROR
             End If
 
             'validate Checksum
             If tools.Checksum_HEX(tData.Substring(0, tData.Length - 4)) <> tools.ConvertHexToUShort(tData.Substring(tData.Length - 4, 4)) Then
                 p_IsValid = False
-                Return 6
+                Return cCHECKSUM_ERROR
             End If
 
             'COMPANY (10 Bytes)
@@ -896,16 +896,16 @@ Public Class ComiButton
 
             If tools.convertShortToHex(tools.CRC16Byte(encrypt)).PadLeft(8, "0"c) <> pEncrypted Then
                 p_IsValid = False
-                Return 5
+                Return cCRC_ERROR
             End If
 
 
         Catch ex As Exception
             'an error occured while reading the data
-            Return 255
+            Return cEXCEPTION_ERROR
         End Try
 
-        Return 0
+        Return cOK
     End Function
 
     Private Sub clearOldData()
@@ -928,7 +928,7 @@ Public Class ComiButton
 
         'Check Adapter Connection
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
 
         Try
@@ -951,12 +951,12 @@ Public Class ComiButton
             Next
 
             If RetVal <> 0 Then
-                Return 3
+                Return cWRITE_ERROR
             End If
 
         Catch ex As Exception
             'an error occured while writing the data
-            Return 255
+            Return cEXCEPTION_ERROR
         End Try
 
         Return RetVal
@@ -967,7 +967,7 @@ Public Class ComiButton
 
         'Check Adapter Connection
         If isAdaptorConnected() = False Then
-            Return 7
+            Return cDISCONNECTED
         End If
 
         'Read All Data at once
@@ -979,7 +979,7 @@ Public Class ComiButton
                 Exit While
             End If
             If (i > 3) Then
-                Return 2
+                Return cREAD_ERROR
             End If
             i += 1
         End While
@@ -1100,10 +1100,8 @@ Public Class ComiButton
                         Catch ex As Exception
                             'Continue, expand input data with expected length would have been best solution (:
                         End Try
-                        RetValue = New ComShift
                         RetValue = tmp_ss
 
-                        pCurrentShift = New ComShift
                         pCurrentShift = tmp_ss
                     Else
                         p_SkippedPages = True
@@ -1125,7 +1123,6 @@ Public Class ComiButton
                             'Continue, expand input data with expected length would have been best solution (:
                         End Try
 
-                        RetValue = New ComShift
                         RetValue = tmp_se
                     Else
                         'Errorhandling
@@ -1177,7 +1174,6 @@ Public Class ComiButton
                             'Continue With generating of ComTrip
                         End Try
                         If tmp_t.isValid Then
-                            RetValue = New ComTrip
                             RetValue = tmp_t
                         Else
                             p_SkippedPages = True
@@ -1208,7 +1204,6 @@ Public Class ComiButton
                             'Continue With generating of ComTrip
                         End Try
 
-                        RetValue = New ComTrip
                         RetValue = tmp_t
                     Else
                         'Errorhandling
@@ -1322,9 +1317,9 @@ Public Class ComiButton
                     i += 1
                     Threading.Thread.Sleep(50)
                 End Try
-            Loop Until i = 3
+            Loop Until i = EFFORTS
 
-            If i = 3 Then Return 255
+            If i = EFFORTS Then Return cEXCEPTION_ERROR
 
             adapter.beginExclusive(True)
             adapter.setSearchAllDevices()
@@ -1334,7 +1329,7 @@ Public Class ComiButton
             connected = True
         Catch ex As Exception
             'an error occured while connecting the adapter
-            Return 255
+            Return cEXCEPTION_ERROR
         End Try
         Return RetVal
     End Function
@@ -1352,7 +1347,7 @@ Public Class ComiButton
             connected = False
         Catch ex As Exception
             'an error occured while disconnecting the adapter
-            Return 255
+            Return cEXCEPTION_ERROR
         End Try
 
         Return RetVal
@@ -1378,12 +1373,12 @@ Public Class ComiButton
     End Function
 
     Public Function importData(ByVal data As String) As Byte Implements _ComiButton.importData
-        If isAdaptorConnected() = False Then Return 7
+        If isAdaptorConnected() = False Then Return cDISCONNECTED
         Return write(0, data)
     End Function
 
     Public Function exportData() As String Implements _ComiButton.exportData
-        If isAdaptorConnected() = False Then Return 7
+        If isAdaptorConnected() = False Then Return cDISCONNECTED
         Return read()
     End Function
 
