@@ -1,7 +1,5 @@
 Imports System.IO.Ports
 Imports System.IO
-Imports System.Web.Script
-Imports System.Web.Script.Serialization.JavaScriptSerializer
 Imports GarlaLix
 Imports System.ComponentModel
 Imports Microsoft.VisualBasic.FileIO

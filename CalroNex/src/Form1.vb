@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Web.Script.Serialization
 Imports System.io
 Imports Microsoft.VisualBasic.DateAndTime
 Imports GarlaLix
