@@ -495,8 +495,6 @@ Public Class ComRFID
 
         intStatus = 0
 
-        Dim buf(20) As Byte
-        Dim msgl(20) As Byte
 
         intStatus = intStatus + rf_init_type(pDeviceID, type)
 
@@ -510,8 +508,6 @@ Public Class ComRFID
 
         intStatus = 0
 
-        Dim buf(20) As Byte
-        Dim msgl(20) As Byte
 
         intStatus = intStatus + rf_antenna_sta(pDeviceID, state)
 
@@ -525,8 +521,6 @@ Public Class ComRFID
 
         intStatus = 0
 
-        Dim buf(20) As Byte
-        Dim msgl(20) As Byte
 
         intStatus = intStatus + rf_light(pDeviceID, state)
 
@@ -1019,7 +1013,6 @@ Public Class ComRFID
                                   ByVal offset As Integer, _
                                   ByVal data As String) As Integer
         Dim intStatus As Integer
-        Dim nRes As Integer
         Dim strData As String = data
         Dim intOffset As Integer = offset
         Dim s As Integer = 8
@@ -1145,7 +1138,6 @@ Public Class ComRFID
         Dim intStatus As Integer
         Dim intOffset As Integer = offset
         Dim intLen As Integer = len
-        Dim strData As String = ""
         Dim strOutput As String = ""
         Dim s As Integer = 32
 
@@ -1298,7 +1290,6 @@ Public Class ComRFID
     Friend Function APDU_ChangeKey(ByVal oldkey() As Byte, _
                                    ByVal newkey() As Byte) As Integer
 
-        Dim newKeyCombined(oldkey.Length - 1) As Byte
 
         Dim str(2) As String
         Dim cmd() As Byte
@@ -1560,13 +1551,13 @@ Public Class ComRFID
         pDeviceVersion = pDeviceVersion.Replace(Chr(0), "")
 
         If Not pDeviceVersion.ToUpper.Contains("SMRF800809".ToUpper) Then
-            intStatus = SetLight(0)
+            intStatus = SetLight(ON_OFF.DISABLE)
             intStatus = rf_ClosePort(pUSB)
             Return 1
         End If
 
 
-        intStatus = intStatus + SetLight(1)
+        intStatus = intStatus + SetLight(ON_OFF.ENABLE)
 
         Return intStatus
 
@@ -1592,20 +1583,20 @@ Public Class ComRFID
 
         intStatus = 0
 
-        intStatus = intStatus + SetLight(0) 'DISABLE
+        intStatus = intStatus + SetLight(ON_OFF.DISABLE)
 
         System.Threading.Thread.Sleep(200)
 
-        intStatus = intStatus + SetAntenna(0) 'DISABLE
-        intStatus = intStatus + SetAntenna(1) 'ENABLE
+        intStatus = intStatus + SetAntenna(ON_OFF.DISABLE)
+        intStatus = intStatus + SetAntenna(ON_OFF.ENABLE)
 
-        intStatus = intStatus + SetLight(1) 'ENABLE
+        intStatus = intStatus + SetLight(ON_OFF.ENABLE)
 
         System.Threading.Thread.Sleep(200)
 
         intStatus = intStatus + SetCardType(CARD_TYPE.ISO14443A) 'RFID_CARD_TYPE_TYPEA
 
-        intStatus = intStatus + SetLight(0) 'DISABLE
+        intStatus = intStatus + SetLight(ON_OFF.DISABLE)
 
         System.Threading.Thread.Sleep(200)
 
@@ -1618,7 +1609,7 @@ Public Class ComRFID
         End If
 
 
-        intStatus = intStatus + SetLight(1)
+        intStatus = intStatus + SetLight(ON_OFF.ENABLE)
 
         System.Threading.Thread.Sleep(200)
 
@@ -1632,7 +1623,7 @@ Public Class ComRFID
             intStatus = intStatus + SelectApplication(pCardApplicationIDs(0))
             intStatus = intStatus + GetFileIDs()
 
-            intStatus = intStatus + SetLight(0)
+            intStatus = intStatus + SetLight(ON_OFF.DISABLE)
 
             System.Threading.Thread.Sleep(200)
 
@@ -1640,7 +1631,7 @@ Public Class ComRFID
                 intStatus = intStatus + RFID_Card_Milavio_Info()
             End If
 
-            intStatus = intStatus + SetLight(1)
+            intStatus = intStatus + SetLight(ON_OFF.ENABLE)
 
             System.Threading.Thread.Sleep(200)
 
@@ -1672,7 +1663,6 @@ Public Class ComRFID
     End Function
     Friend Function RFID_Card_Milavio_Info(ByVal data As String) As Integer
         Dim intStatus As Integer = 0
-        Dim nRes As Integer
         pMilavioInfo = data
         Try
             Dim pos As Byte = 0
@@ -1801,7 +1791,7 @@ Public Class ComRFID
     End Sub
     Public Function readNext() As Object Implements _ComRFID.readNext
 
-        Dim str As Object = New Object
+        Dim record As Object = New Object
 
         Dim result As String = ""
 
@@ -1814,7 +1804,7 @@ Public Class ComRFID
                     Dim temp As New ComShift(result)
                     If temp.isValid Then
                         pPosition += 126
-                        str = temp
+                        record = temp
                         pCurrentShift = temp
                     Else
                         p_SkippedPages = True
@@ -1826,7 +1816,7 @@ Public Class ComRFID
                     If temp.isValid Then
                         pPosition += 126
                         temp.addShiftStartData(pCurrentShift)
-                        str = temp
+                        record = temp
                     Else
                         p_SkippedPages = True
                     End If
@@ -1860,7 +1850,7 @@ Public Class ComRFID
                         End If
 
                         If temp.isValid Then
-                            str = temp
+                            record = temp
                         Else
                             p_SkippedPages = True
                         End If
@@ -1885,7 +1875,7 @@ Public Class ComRFID
 
                         Catch ex As Exception
                         End Try
-                        str = temp
+                        record = temp
                     Else
                         p_SkippedPages = True
                     End If
@@ -1897,10 +1887,10 @@ Public Class ComRFID
                 Return Nothing
             End If
         Catch ex As Exception
-            Return CByte(&HFF)
+            Return cEXCEPTION_ERROR
         End Try
 
-        Return str
+        Return record
 
     End Function
     Private Function calcExtraVatLength(ByVal data As String) As Integer
@@ -1960,10 +1950,8 @@ Public Class ComRFID
                                                          ConvertHexToByte(pCardSerial.Substring(2, 2)), _
                                                          ConvertHexToByte(pCardSerial.Substring(0, 2)), _
                                                          drv2})).PadLeft(8, "0")
-        Dim cfg As Byte = configuration
         Dim res1(4) As Byte
         Dim res2(6) As Byte
-        Dim startAddr As UInt16 = firstWriteAddress
         Dim vr As New Version(System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString.Replace(Chr(0), ""))
         Dim vers As Integer = (vr.Major * 10000 + vr.Minor * 1000 + vr.Build * 100 + vr.Revision)
         Dim date2 As DateTime = DateTime.Now
@@ -1983,16 +1971,16 @@ Public Class ComRFID
                                   convertByteToHex(date2.Hour) & _
                                   convertByteToHex(date2.Minute) & _
                                   enc & _
-                                  convertByteToHex(cfg) & _
+                                  convertByteToHex(configuration) & _
                                   convertStingToHex(cmpId) & _
                                   "".PadRight(res2.Length * 2, "0") & _
-                                  convertShortToHex(startAddr) & _
+                                  convertShortToHex(firstWriteAddress) & _
                                   convertShortToHex(vers)
         Dim check As UInt16 = Checksum_HEX(HexString)
 
         HexString &= convertShortToHex(check)
 
-        If (cfg And &H8) = &H8 Then
+        If (configuration And &H8) = &H8 Then
             HexString = HexString & convertStingToHex(fullname).PadRight(16 * 8 * 2, "0")
         End If
 
@@ -2101,9 +2089,9 @@ Public Class ComRFID
         returnStr.Append(("".PadRight(25) & "RFID SETTINGS") & System.Environment.NewLine)
         returnStr.Append("**************************************************************")
         returnStr.Append(System.Environment.NewLine)
-        returnStr.Append(("LibraryVersion: ".PadRight(NFC_HEADER_LENGTH) & LibraryVersion) & System.Environment.NewLine)
-        returnStr.Append(("isValid: ".PadRight(NFC_HEADER_LENGTH) & Me.isValid) & System.Environment.NewLine)
-        returnStr.Append(("pagesSkipped: ".PadRight(NFC_HEADER_LENGTH) & Me.pagesSkipped) & System.Environment.NewLine)
+        returnStr.Append(("LibraryVersion: ".PadRight(16) & LibraryVersion) & System.Environment.NewLine)
+        returnStr.Append(("isValid: ".PadRight(16) & Me.isValid) & System.Environment.NewLine)
+        returnStr.Append(("pagesSkipped: ".PadRight(16) & Me.pagesSkipped) & System.Environment.NewLine)
         returnStr.Append(System.Environment.NewLine)
 
         returnStr.Append(("CARD SERIAL: ".PadRight(13) & pCardSerial) & System.Environment.NewLine)
@@ -2192,10 +2180,10 @@ Public Class ComRFID
 
                 Dim lastSemicolonPosition As String = lines(y).LastIndexOf(";")
 
-                Dim str1 As String = lines(y).Substring(0, lastSemicolonPosition + 1)
-                Dim str3 As String = lines(y).Substring(lastSemicolonPosition + 1, lines(y).Length - (lastSemicolonPosition + 1))
-                Dim str2 As String = CalculateSignature(str1)
-                If str3 <> str2 Then
+                Dim header As String = lines(y).Substring(0, lastSemicolonPosition + 1)
+                Dim signature As String = lines(y).Substring(lastSemicolonPosition + 1, lines(y).Length - (lastSemicolonPosition + 1))
+                Dim created As String = CalculateSignature(header)
+                If signature <> created Then
                     result = False
                     pGoBD_Errors.Add(lines(y))
                 End If

@@ -926,7 +926,7 @@ Public Class ComShift
 
         End If
 
-        Dim lblSum As Short = 0
+        Dim sum As Short = 0
 
         ' Both layouts add up to 568 bits, which is 71 bytes or 142 hex characters, so the
         ' checksum byte sits at hex offset 142 for either type. Start: 8 + 272 + 160 + 26 + 102
@@ -934,13 +934,13 @@ Public Class ComShift
         ' compared.
         If dataType = "S" Then
             pChecksum = ConvertHexToByte(data.Substring(142, 2))
-            lblSum = Checksum_HEX(data.Substring(0, 142)) And 255
+            sum = Checksum_HEX(data.Substring(0, 142)) And 255
         ElseIf dataType = "E" Then
             pChecksum = ConvertHexToByte(data.Substring(142, 2))
-            lblSum = Checksum_HEX(data.Substring(0, 142)) And 255
+            sum = Checksum_HEX(data.Substring(0, 142)) And 255
         End If
 
-        If lblSum = pChecksum Then
+        If sum = pChecksum Then
             setValid(True)
         Else
             setValid(False)

@@ -113,7 +113,6 @@ Public Class ComTrip
     ''' by loadTrip.
     ''' </summary>
     Public Sub New(ByVal data As String)
-        MyBase.New()
         If data.Length < 9 Then
             setValid(False)
             Exit Sub
@@ -128,7 +127,6 @@ Public Class ComTrip
     ''' throwing.
     ''' </summary>
     Friend Sub New(ByVal data() As String)
-        MyBase.New()
         Try
             Dim offsett As Integer = If(data.Length = 114, 1, 0)
             ' Normal-trip distance, fare and VAT columns sit four places further right than the
@@ -325,7 +323,7 @@ Public Class ComTrip
             Return pTotalDistance
         End Get
         Protected Friend Set(ByVal Value As Integer)
-            pTotalDistance = CInt(Value)
+            pTotalDistance = Value
         End Set
     End Property
 
@@ -334,7 +332,7 @@ Public Class ComTrip
             Return pTotalDistanceHired
         End Get
         Protected Friend Set(ByVal Value As Integer)
-            pTotalDistanceHired = CInt(Value)
+            pTotalDistanceHired = Value
         End Set
     End Property
 
@@ -937,7 +935,7 @@ Public Class ComTrip
     Friend Sub addExtraVatAnalysis(ByVal data As String)
         Dim tmp As Integer = getBits(data, 0, 10)
         Dim pos As Integer = 10
-        Dim tch As Byte
+        Dim checksumByte As Byte
         For i As Integer = 0 To 9
             If (tmp And 1) = 1 Then
                 pVatAnalysis(i) = CDbl(getBits(data, pos, 18) / (10 ^ DECIMALS))
@@ -947,8 +945,8 @@ Public Class ComTrip
             End If
             tmp = tmp >> 1
         Next
-        tch = ConvertHexToByte(data.Substring(data.Length - 2, 2))
-        If (Checksum_HEX(data.Substring(0, data.Length - 2)) And &HFF) <> tch Then
+        checksumByte = ConvertHexToByte(data.Substring(data.Length - 2, 2))
+        If (Checksum_HEX(data.Substring(0, data.Length - 2)) And &HFF) <> checksumByte Then
             setValid(False)
         End If
     End Sub
@@ -996,7 +994,6 @@ Public Class ComTrip
         ' Both the duration and the end time grow, so the end stays start plus duration.
         pDuration += tmp
         pEndDateTime = pEndDateTime.AddMinutes(tmp)
-        Dim sid As String = data.Substring(6, 8)
         ' Flag byte bits: 1 automatic break, 2 seat contact, 4 summer time support, 8 summer time
         ' at start, 16 summer time at end.
         pAutoBreak = Convert.ToBoolean(ConvertHexToByte(data.Substring(14, 2)) And 1)
