@@ -237,7 +237,7 @@ Public Class ComRFID
                 pTotalMemory = 510
                 pCardSize = "1kB"
             Else
-                pCardSize = "-"
+                pCardSize = cNONE
             End If
 
             Return pCardSize

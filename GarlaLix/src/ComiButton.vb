@@ -255,7 +255,7 @@ Public Class ComiButton
             p_Description = "64kb NV RAM"
         Else
             'no iButton selected or not supported
-            p_Model = "-"
+            p_Model = cNONE
             p_TotalLength = 0
             p_PageSize = 0
             p_FirstDataAddress = 0
@@ -703,7 +703,7 @@ Public Class ComiButton
 
 
         'CONFIGURATION FLAGS (1 Byte)
-        pConfigurationFlags = CByte(configuration)
+        pConfigurationFlags = configuration
         'RESERVED
         For i As Integer = 0 To pReserved_1.Length - 1
             pReserved_1(i) = 0
@@ -807,14 +807,14 @@ Public Class ComiButton
 
             'COMPANY (10 Bytes)
             pCompany = tools.convertHexToString(tData.Substring(pIndex, 2 * 11))
-            pIndex = CInt(pIndex + 11 * 2)
+            pIndex = pIndex + 11 * 2
 
             'DRIVER ID (6 Bytes) + Chr(0)
             pDriver = tools.convertHexToString(tData.Substring(pIndex, 2 * 6))
-            pIndex = CInt(pIndex + 12)
+            pIndex = pIndex + 12
 
             'Reserved 1 (5 x 2 Bytes = integer 80 Bits)
-            pIndex = CInt(pIndex + pReserved_1.Length * 2)
+            pIndex = pIndex + pReserved_1.Length * 2
 
             'Maximum number of samples := Empty Places To Write
             pSize = tools.ConvertHexToUShort(tData.Substring(pIndex, 4))
@@ -974,7 +974,7 @@ Public Class ComiButton
         Dim i As Integer = 1
         While True
             pData = read(p_FirstDataAddress, pNextWriteAddress - p_FirstDataAddress)
-            If pData <> Byte.MaxValue.ToString Then
+            If pData <> cEXCEPTION_ERROR.ToString Then
                 p_RawData = pData
                 Exit While
             End If
@@ -1219,7 +1219,7 @@ Public Class ComiButton
             End If
 
         Catch ex As Exception
-            Return Byte.MaxValue
+            Return cEXCEPTION_ERROR
         End Try
 
         Return RetValue
@@ -1233,7 +1233,7 @@ Public Class ComiButton
         If isAdaptorConnected() = False Then
 
             RetVal = New String(0) {}
-            RetVal(0) = CByte(7)
+            RetVal(0) = cDISCONNECTED
             Return RetVal
         End If
 
@@ -1259,12 +1259,12 @@ Public Class ComiButton
                 Threading.Thread.Sleep(50)
             Catch ex As Exception
                 ReDim RetVal(0)
-                RetVal(0) = Byte.MaxValue.ToString
+                RetVal(0) = cEXCEPTION_ERROR.ToString
                 Return RetVal
             End Try
             If RetVal.Length = 0 And i > 3 Then
                 ReDim RetVal(0)
-                RetVal(0) = "-"
+                RetVal(0) = cNONE
             End If
             i += 1
         Loop Until RetVal.Length > 0
@@ -1504,21 +1504,21 @@ Public Class ComiButton
 
         While (True)
             Try
-                Dim shift As Object = readNext()
-                If TypeOf (shift) Is ComTrip Then
-                    Dim trip As ComTrip = CType(shift, ComTrip)
+                Dim record As Object = readNext()
+                If TypeOf (record) Is ComTrip Then
+                    Dim trip As ComTrip = CType(record, ComTrip)
                     result.Append(trip.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10))
-                ElseIf TypeOf (shift) Is ComShift Then
-                    Dim sh As ComShift = CType(shift, ComShift)
+                ElseIf TypeOf (record) Is ComShift Then
+                    Dim sh As ComShift = CType(record, ComShift)
                     Console.Write(sh.ToString)
                     result.Append(sh.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10))
-                ElseIf shift Is Nothing Then
+                ElseIf record Is Nothing Then
                     'readNext() returns Nothing if iterator is at end, therefor exitLoop
                     Exit While
                 Else
-                    result.Append("Unknown: " & shift.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10))
+                    result.Append("Unknown: " & record.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10))
                     'readNext() returns a Byte when it can't read on and stays where it is
-                    If TypeOf (shift) Is Byte Then Exit While
+                    If TypeOf (record) Is Byte Then Exit While
                 End If
             Catch ex As Exception
                 result.Append("Exception!!!" & ex.Message & Chr(13) & Chr(10) & Chr(13) & Chr(10))
