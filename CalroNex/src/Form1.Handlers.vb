@@ -273,19 +273,19 @@ Partial Public Class Form1
                     ' with an earlier download.
                     saveFile(Directory.GetCurrentDirectory() + "\gprs.txt", "", False)
                     Do
-                        Dim str As Object = gprsCom.readNext
+                        Dim record As Object = gprsCom.readNext
 
                         Try
                             ' readNext returns 100 after the last record. A record that cannot be
                             ' compared with 100 throws here. The exception is swallowed and that
                             ' record is still written.
-                            If str = 100 Then
+                            If record = 100 Then
                                 Exit Do
                             End If
                         Catch ex As Exception
                         End Try
 
-                        saveFile(Directory.GetCurrentDirectory() + "\gprs.txt", str.ToString, True)
+                        saveFile(Directory.GetCurrentDirectory() + "\gprs.txt", record.ToString, True)
                     Loop While 1
                 End If
             Else

@@ -83,20 +83,20 @@ Module fileModule
 
 #Region "Text file"
     Public Sub saveFile(ByVal path As String, ByVal data As String, ByVal append As Boolean)
-        Dim str As StreamWriter = Nothing
+        Dim writer As StreamWriter = Nothing
         Try
             If File.Exists(path) Then
-                str = New StreamWriter(path, append, System.Text.Encoding.Default)
+                writer = New StreamWriter(path, append, System.Text.Encoding.Default)
             Else
-                str = File.CreateText(path)
+                writer = File.CreateText(path)
             End If
-            str.Write(data)
+            writer.Write(data)
         Catch ex As Exception
             Throw
         Finally
-            If str IsNot Nothing Then
-                str.Close()
-                str.Dispose()
+            If writer IsNot Nothing Then
+                writer.Close()
+                writer.Dispose()
             End If
         End Try
     End Sub
@@ -186,30 +186,30 @@ Module fileModule
             Dim resp As WebResponse = req.GetResponse
             webStream = resp.GetResponseStream
 
-            Dim mas(100000) As Byte
-            Dim lng As Integer = mas.Length
+            Dim buffer(100000) As Byte
+            Dim remaining As Integer = buffer.Length
             Dim offset As Integer = 0
 
-            While (lng > 0)
-                Dim r As Integer = webStream.Read(mas, offset, lng)
-                If (r = 0) Then
+            While (remaining > 0)
+                Dim count As Integer = webStream.Read(buffer, offset, remaining)
+                If (count = 0) Then
                     Exit While
                 End If
-                offset = offset + r
-                lng = lng - r
-                If lng = 0 Then
-                    ReDim Preserve mas(mas.Length * 2 - 1)
-                    lng = mas.Length - offset
+                offset = offset + count
+                remaining = remaining - count
+                If remaining = 0 Then
+                    ReDim Preserve buffer(buffer.Length * 2 - 1)
+                    remaining = buffer.Length - offset
                 End If
             End While
             Dim tempPath As String = Path.GetTempFileName()
-            Dim FSC As New FileStream(tempPath, FileMode.Create, FileAccess.ReadWrite)
-            FSC.Write(mas, 0, offset)
-            FSC.Position = 0
-            str = loadFile(FSC)
+            Dim tempFile As New FileStream(tempPath, FileMode.Create, FileAccess.ReadWrite)
+            tempFile.Write(buffer, 0, offset)
+            tempFile.Position = 0
+            str = loadFile(tempFile)
             webStream.Close()
             resp.Close()
-            FSC.Close()
+            tempFile.Close()
             File.Delete(tempPath)
 
         Catch ex As Exception
